@@ -418,7 +418,7 @@ Module mdlLoadSave
             Dtbl.Columns.Add("階層利用", Type.GetType("System.String"))
             Dtbl.Columns.Add("ブロック", Type.GetType("System.String"))
             Dtbl.Columns.Add("置換文字列", Type.GetType("System.String"))
-            Dtbl.Columns.Add("DanJINo", Type.GetType("System.String"))
+            Dtbl.Columns.Add("DanJiNo", Type.GetType("System.String"))
             Dtbl.Columns.Add("XMLNo", Type.GetType("System.String"))
             Dtbl = Nothing
             'XMLデータ用データテーブル定義（字）
@@ -428,7 +428,7 @@ Module mdlLoadSave
             Dtbl.Columns.Add("属性", Type.GetType("System.String"))
             Dtbl.Columns.Add("ブロック", Type.GetType("System.String"))
             Dtbl.Columns.Add("置換文字列", Type.GetType("System.String"))
-            Dtbl.Columns.Add("DanJINo", Type.GetType("System.String"))
+            Dtbl.Columns.Add("DanJiNo", Type.GetType("System.String"))
             Dtbl.Columns.Add("XMLNo", Type.GetType("System.String"))
             Dtbl = Nothing
 
