@@ -34,9 +34,7 @@ my (%kind, $rootname, @prules, @irules);
 
 my ($mode, $in, $out, $t1, $t2, $inenc, $outenc, $filter) = @ARGV;
 eval { main(); 1 } or do {
-    my $e = $@;
-    $e =~ s/ at \S+ line \d+\.?\n?$//;
-    chomp $e;
+    (my $e = $@) =~ s/( at \S+ line \d+\.?)?\n?$//;
     $e = encode('utf-8', $e) if utf8::is_utf8($e);
     print STDERR "MCB2-conv.pl (stand-in): error: $e\n";
     exit 1;
@@ -101,6 +99,7 @@ sub load_tables {
 sub compile {
     my ($r) = @_;
     my ($re, $lit) = ('', '');
+    $r->{keys} = [];
     for my $part (split /(\$ATTRVAL\[[^\]]*\]|\$ATTRS|\$\d+)/, $r->{repl}) {
         if ($part =~ /^\$(?:ATTRVAL\[([^\]]*)\]|(ATTRS)|(\d+))$/) {
             push @{ $r->{keys} }, defined $1 ? "\@$1" : defined $2 ? 'ATTRS' : "\$$3";
@@ -135,7 +134,7 @@ sub forward {
 sub para {
     my ($n, $lines) = @_;
     my $t = '';
-    for my $x (content($n), undef) {
+    for my $x (content($n), undef) {    # the final undef flushes the last run of text
         if (defined $x && !ref $x) { $t .= $x; next }
         $t =~ s/^ +| +$//g;
         push @$lines, apply(find_rule(\@prules, $n), $n, $t) if $t ne '';
@@ -149,8 +148,8 @@ sub content {
     my ($n) = @_;
     my @parts;
     for my $k (@{ $n->{kids} }) {
-        my $kd = ref $k ? $kind{ $k->{name} } // '' : 'p';
-        if ($kd eq 'p') { push @parts, $k; next }
+        my $kd = ref $k ? $kind{ $k->{name} } // '' : 'text';
+        if ($kd eq 'text' || $kd eq 'p') { push @parts, $k; next }
         my @sub = content($k);
         if ($kd eq 'c') {
             push @parts, apply(find_rule(\@irules, $k), $k, join '', grep { !ref } @sub), grep { ref } @sub;
@@ -254,13 +253,13 @@ sub inline_xml {
 sub build {
     my ($r, $v) = @_;
     my %cap;
-    @cap{ @{ $r->{keys} || [] } } = @$v if $r->{keys};
+    @cap{ @{ $r->{keys} } } = @$v;
     my @attrs = @{ $r->{attrs} };
     my %seen = map { $_->[0] => 1 } @attrs;
     if (defined $cap{ATTRS}) {
         while ($cap{ATTRS} =~ /([^\s=]+)="([^"]*)"/g) { push @attrs, [$1, $2] unless $seen{$1}++ }
     }
-    for my $k (@{ $r->{keys} || [] }) {
+    for my $k (@{ $r->{keys} }) {
         push @attrs, [substr($k, 1), $cap{$k}] if $k =~ /^\@/ && !$seen{ substr($k, 1) }++;
     }
     my $tag = $r->{name} . join '', map { qq( $_->[0]=") . esc($_->[1]) . '"' } @attrs;
@@ -278,26 +277,15 @@ sub unent {
     return $s;
 }
 
-sub slurp {
-    my ($f) = @_;
-    open my $fh, '<:raw', $f or die "cannot read $f: $!\n";
-    local $/;
-    my $d = <$fh>;
-    return $d // '';
-}
+sub slurp { open my $fh, '<:raw', $_[0] or die "cannot read $_[0]: $!\n"; local $/; return <$fh> // '' }
 
 sub write_file {
-    my ($f, $data) = @_;
-    open my $fh, '>:raw', $f or die "cannot write $f: $!\n";
-    print $fh $data;
-    close $fh or die "cannot write $f: $!\n";
+    open my $fh, '>:raw', $_[0] or die "cannot write $_[0]: $!\n";
+    print $fh $_[1];
+    close $fh or die "cannot write $_[0]: $!\n";
 }
 
-sub read_lines {
-    my $t = decode('utf-8', slurp($_[0]));
-    $t =~ s/^\x{FEFF}//;
-    return split /\r?\n/, $t;
-}
+sub read_lines { (my $t = decode('utf-8', slurp($_[0]))) =~ s/^\x{FEFF}//; return split /\r?\n/, $t }
 
 # Run FILTER with the same perl: bytes of $from on its stdin, its stdout into $to.
 sub run_filter {
@@ -309,7 +297,7 @@ sub run_filter {
     my $rc = system($^X, $f);
     open STDIN, '<&', $oldin;
     open STDOUT, '>&', $oldout;
-    $rc == 0 or die "filter $f failed (" . ($rc == -1 ? "cannot run: $!" : "exit status " . ($? >> 8)) . ")\n";
+    $rc == 0 or unlink($to), die "filter $f failed (" . ($rc == -1 ? "cannot run: $!" : "exit status " . ($? >> 8)) . ")\n";
 }
 
 sub note { print STDERR encode('utf-8', "MCB2-conv.pl (stand-in): note: $_[0]\n") }
