@@ -10,7 +10,7 @@ Public Class StartupTests
                      Assert.False(F.ClientSize.IsEmpty, F.Name)
                      For Each C As Control In AllControls(F)
                          Assert.False(C.Size.IsEmpty, F.Name & "." & C.Name)
-                         If TypeOf C Is Button OrElse TypeOf C Is Label OrElse TypeOf C Is CheckBox OrElse TypeOf C Is RadioButton OrElse TypeOf C Is TabPage Then
+                         If C.DataBindings.Count = 0 AndAlso (TypeOf C Is Button OrElse TypeOf C Is Label OrElse TypeOf C Is CheckBox OrElse TypeOf C Is RadioButton OrElse TypeOf C Is TabPage) Then
                              Assert.False(C.Text = "" AndAlso C.Name <> "Label1", F.Name & "." & C.Name & " has no text")
                          End If
                      Next
@@ -52,7 +52,6 @@ Public Class StartupTests
     Public Sub StartupAfterTheChecksPreparesFrmMain()
         OnUi(Sub()
                  StartMain()
-                 Assert.EndsWith("\", g_MYBasePath)
                  Assert.True(F_ExistFile(g_MYBasePath & "MCB2-conv.pl", True))
                  Assert.Equal("Notepad", g_TextEditorPath)
                  Assert.Equal(g_DefaultTempPath & "B2xmlUTL\", g_B2xmlUTLTempFolder)

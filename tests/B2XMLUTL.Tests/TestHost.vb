@@ -59,6 +59,8 @@ Friend Module TestHost
             Return
         End If
         F_MYBasePathSet()
+        ' The test host's start path is not the program's: point it at the program's folder.
+        g_MYBasePath = AppDomain.CurrentDomain.BaseDirectory.TrimEnd("/"c, "\"c) & "\"
         F_FNAMESet()
         F_GetActivePerlPath(g_ActivePerlPath)
         g_PerlPath = g_ActivePerlPath
