@@ -227,7 +227,7 @@ Module mdlOptionCommon
     '********************************************************************************
     Public Function F_OpenTextEditor(ByVal FileName As String) As Boolean
         Try
-            Dim Info As New ProcessStartInfo(g_TextEditorPath, """" & FileName & """")
+            Dim Info As New ProcessStartInfo(g_TextEditorPath, """" & F_NativePath(FileName) & """")
             Info.UseShellExecute = False
             Process.Start(Info)
             Return True
