@@ -2,22 +2,34 @@ Imports System.Reflection
 
 ''' <summary>The main window's table jobs: New, Open, Save / Save As, the save prompt, tabs, Check.</summary>
 Public Class TableJobTests
+    Implements IDisposable
+
+    ''' <summary>Leaves the temp folder empty, as the program's start does, the editor and no replace window.</summary>
+    Public Sub Dispose() Implements IDisposable.Dispose
+        OnUi(Sub()
+                 g_TextEditorPath = "Notepad"
+                 If g_ReplaceFormFlG Then g_frmRep.Close()
+                 F_DeleteDirectory(g_B2xmlUTLTempFolder)
+                 F_MakeFolder(g_B2xmlUTLTempFolder)
+             End Sub)
+    End Sub
+
     Private Const Doc As String = "<?xml version=""1.0"" encoding=""{0}""?>" & vbLf & "<!DOCTYPE doc SYSTEM ""doc.dtd"">" & vbLf &
         "<doc><title>見出し</title><sec><title>節</title><p id=""a"">本文の<em>強調</em>です。</p>" & vbLf & "<p>二つ目<em>語</em></p></sec><p>結び</p></doc>"
 
-    Private Shared ReadOnly Table As String = String.Join(vbCrLf, {"# table", "doc	p	y", "title	p	y", "sec	p	y", "p	p	y", "em	c	y", "note	p	y", "",
+    Private Shared ReadOnly Table As String = String.Join(vbCrLf, {"# table", "doc\tp\ty", "title\tp\ty", "sec\tp\ty", "p\tp\ty", "em\tc\ty", "note\tp\ty", "",
         "<Para-rule>", "<""doc""><M doc> : <C doc>", "<""doc_end""><M doc_end> : <C /doc>",
         "<""sec""><M sec> : { pushContext sec }<C sec>", "<""sec_end""><M sec_end> : { popContext }<C /sec>",
         "/ sec / <""title""><M title>$1¶<""title_end""><M title_end> : <""節見出し"">$1", "<""title""><M title>$1 : <""見出し"">$1",
         "<""title_end""><M title_end> : <C />", "<""p""><M p id=""a"">$1 : <""本文A"">$1", "<""p""><M p>$1 : <""本文"">$1",
         "<""p_end""><M p_end> : <C />", "<""note""><M note>$1 : <""注"">$1", "</Para-rule>",
-        "<Inline-rule>", "<M em>$1 : <S 強調>$1", "<M em_end> : <S>", "<M strong>$1 : <S 太字>$1", "</Inline-rule>", ""})
+        "<Inline-rule>", "<M em>$1 : <S 強調>$1", "<M em_end> : <S>", "<M strong>$1 : <S 太字>$1", "</Inline-rule>", ""}).Replace("\t", vbTab)
 
     ''' <summary>Calls a frmMain handler as its menu does, answering its dialogs; returns the messages.</summary>
     Private Shared Function Run(ByVal Name As String, ParamArray Answers() As Object) As List(Of String)
         Dim M As MethodInfo = GetType(frmMain).GetMethod(Name, BindingFlags.NonPublic Or BindingFlags.Instance)
         OnUi(Sub()
-                 ' Mono shows a file dialog's one form each time; let TestHost answer it again.
+                 ' Mono's file dialog shows its one form each time: unmark it when hidden, so TestHost answers it again.
                  For Each D As FileDialog In New FileDialog() {Main.OpenFileDialog, Main.SaveFileDialog}
                      Dim F As Form = CType(GetType(FileDialog).GetField("form", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(D), Form)
                      RemoveHandler F.VisibleChanged, AddressOf Unanswer
@@ -70,7 +82,6 @@ Public Class TableJobTests
             If File.Exists(Copy) Then Threading.Thread.Sleep(100) : Exit For
             Threading.Thread.Sleep(50)
         Next
-        g_TextEditorPath = "Notepad"
         Return File.ReadAllText(Copy)
     End Function
 
@@ -107,7 +118,7 @@ Public Class TableJobTests
         Assert.Equal(Tree.Zip(Merged, Function(T, M) T & "|" & M).Select(Function(R) R.Replace("p|有|○", "p|有|id=""a""")).ToArray(), Rows(1))
         Assert.Equal(New String() {"em|有|－|－|<S 強調>$1", "/em|－|－|－|<S>", "em|有|－|－|<S 強調>$1", "/em|－|－|－|<S>"}, Rows(2))
         OnUi(Sub() Assert.Equal(g_AppliTitle & " - t[" & Path.Combine(Folder, "doc.xml") & "]", Main.Text))
-        Assert.Equal(String.Join(vbCrLf, {"note	p	y", "<Para-rule>", "<""note""><M note>$1 : <""注"">$1", "</Para-rule>",
+        Assert.Equal(String.Join(vbCrLf, {"note" & vbTab & "p" & vbTab & "y", "<Para-rule>", "<""note""><M note>$1 : <""注"">$1", "</Para-rule>",
                                           "<Inline-rule>", "<M strong>$1 : <S 太字>$1", "</Inline-rule>", ""}), Opened(Copy).TrimStart(ChrW(&HFEFF)))
     End Sub
 
@@ -179,7 +190,6 @@ Public Class TableJobTests
                  Assert.Equal(4, Main.JiDGV.Rows.Count)
                  Main.TabControl.SelectedIndex = 0
                  Assert.False(g_frmRep.Visible)
-                 g_frmRep.Close()
              End Sub)
     End Sub
 
@@ -234,5 +244,25 @@ Public Class TableJobTests
         Assert.Equal(2, Shown.Count)
         Assert.EndsWith("もう一度、先頭行からチェックしますか？", Shown(0))
         Assert.Equal("「置換設定(字)」にチェック箇所はありませんでした。", Shown(1))
+    End Sub
+
+    <Fact>
+    Public Sub JobsRefuseWhatTheyCannotUseAndKeepOrClearTheData()
+        Dim Folder As String = Prepare()
+        Dim Xml As String = Path.Combine(Folder, "doc.xml")
+        Assert.Equal("XMLファイルが指定されていないため、保存できません。", Assert.Single(Run("SaveMenu_Click")))
+        Assert.Equal("XMLファイルが指定されていないため、チェックできません。", Assert.Single(Run("Check2Menu_Click")))
+        Assert.Equal("XMLファイルを読み込めませんでした。", Assert.Single(Run("NewMenu_Click", WriteText(Folder, "bad.xml", "<doc><p>x</doc>"))))
+        Assert.Empty(Rows(0))
+        Run("NewMenu_Click", Xml)
+        Assert.StartsWith("「基本設定」はチェックできません。", Assert.Single(Run("CheckDoMenu_Click")))
+        ' Cancelling the XML file after the table keeps what is loaded; a table that can't be read clears it.
+        Run("OpenMenu_Click", DialogResult.No, Path.Combine(Folder, "t.b2x"), Nothing)
+        Assert.Equal(Xml, g_XMLFileName)
+        Assert.Equal(14, Rows(1).Length)
+        Dim Bad As String = WriteText(Folder, "bad.b2x", Table.Replace("<M em>$1 : <S 強調>$1", "em : <S 強調>$1"))
+        Assert.Equal("変換テーブルファイルのデータ解析に失敗しました。", Run("OpenMenu_Click", DialogResult.No, Bad, Xml).Last())
+        Assert.Empty(Rows(1))
+        Assert.Equal("", g_XMLFileName)
     End Sub
 End Class
