@@ -243,10 +243,13 @@ Module mdlOptionCommon
     End Function
     Public Function F_OpenFile2(ByVal FileName As String) As Boolean
         Try
-            Dim Info As New ProcessStartInfo(F_NativePath(FileName))
-            Info.UseShellExecute = True
-            Process.Start(Info)
-            Return True
+            'Mono の ShellExecute は文書を xdg-open に渡す前に失敗を返すので、xdg-open を直接起動し、その結果を返す
+            Dim Info As New ProcessStartInfo("xdg-open", """" & F_NativePath(FileName) & """")
+            Info.UseShellExecute = False
+            Using Proc As Process = Process.Start(Info)
+                Proc.WaitForExit()
+                Return Proc.ExitCode = 0
+            End Using
         Catch ex As Exception
             Return False
         End Try
