@@ -55,6 +55,8 @@ Friend Module TestHost
     ''' <summary>What frmMain_Load does after the mutex and licence checks; once per run.</summary>
     Public Sub StartMain()
         If Started Then
+            ' A test may have run F_MYBasePathSet (the licence check's): the program's folder again.
+            g_MYBasePath = AppDomain.CurrentDomain.BaseDirectory.TrimEnd("/"c, "\"c) & "\"
             Main.F_SetMainDefault(0)
             Return
         End If
