@@ -214,9 +214,9 @@ Module mdlB2xmlUTL
 
         Dim al As Object
         al = CreateObject("VBScript.RegExp")
-        Dim ptn1 As String = "([^\\])\\u([0-9a-fA-F])"
+        Dim ptn1 As String = "(^|[^\\])\\u([0-9a-fA-F])"
         ' Only \_ followed by a lowercase letter is converted.
-        Dim ptn2 As String = "([^\\])\\_([a-z])"
+        Dim ptn2 As String = "(^|[^\\])\\_([a-z])"
         Dim strRead As String
         ' The output file is overwritten, and both files use the system ANSI code page.
         Dim sw As New System.IO.StreamWriter(newFile, False, System.Text.Encoding.Default)

@@ -196,7 +196,7 @@ Public Class ToolTests
 
     <Fact>
     Public Sub MakeFilterFromAStringTable()
-        Dim Rep As String = WriteText(Folder, "rep.txt", String.Join(vbLf, {"# 置換表", "東京\tTokyo", "x\u2014\t—", "no tab", "(\tbad", ""}).Replace("\t", vbTab))
+        Dim Rep As String = WriteText(Folder, "rep.txt", String.Join(vbLf, {"# 置換表", "東京\tTokyo", "\u2014\t—", "no tab", "(\tbad", ""}).Replace("\t", vbTab))
         Dim Rev As String = WriteText(Folder, "rev.txt", "AB" & vbTab & "a\nb" & vbLf)
         Dim Pl As String = Path.Combine(Folder, "f.pl")
         Dim First As String = ""
@@ -207,7 +207,7 @@ Public Class ToolTests
                 F.FilterNameButton.PerformClick()
                 F.RepTableButton.PerformClick()
                 F.MakeButton.PerformClick()
-                First = Perl(Pl, "東京 x\u2014" & vbLf & "a" & vbLf & "b" & vbLf)
+                First = Perl(Pl, "東京 \u2014 2014" & vbLf & "a" & vbLf & "b" & vbLf)
                 ' 逆変換用 searches the second column; 複数行 lets a search span lines.
                 F.RepTableButton.PerformClick()
                 F.ReverseCheck.Checked = True
@@ -218,7 +218,7 @@ Public Class ToolTests
         Assert.Equal({"フィルタープログラムが作成されました。" & vbCrLf & "変換テーブルに問題がある可能性があります。" & vbCrLf & "チェック結果を開いて確認しますか？",
                       "指定されているフィルターファイル名は既に存在します。" & vbCrLf & "このまま処理を続けますか？",
                       "フィルタープログラムが作成されました。" & vbCrLf & "ファイルを開いて確認しますか？"}, Messages)
-        Assert.Equal("Tokyo —" & vbLf & "a" & vbLf & "b" & vbLf, First)
+        Assert.Equal("Tokyo — 2014" & vbLf & "a" & vbLf & "b" & vbLf, First)
         Assert.Equal("AB" & vbLf & "c" & vbLf, Perl(Pl, "a" & vbLf & "b" & vbLf & "c" & vbLf))
         ' The lines it could not use are listed in the check file it offered.
         Dim CheckFile As String = Assert.Single(Opened(1)).Substring("Notepad ".Length)
