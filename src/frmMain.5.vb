@@ -595,16 +595,16 @@ Partial Public Class frmMain
 
                                     If InStr(1, NaiyoTmp, "／■■■／") > 0 Then
                                         strmessage = Split(NaiyoTmp, "／■■■／")
-                                        ' Takes (level of this entry − level of the row) segments
-                                        ' and stops the walk. For example, row level 2 and entry
-                                        ' level 4 gives a limit of 1, so segments 0 and 1 are
-                                        ' appended. At the same or a shallower level the loop body
-                                        ' never runs, and the walk just ends. When there are too
+                                        ' Takes segments 0 to (level of this entry − level of the
+                                        ' row), the text from this entry back up to the row, and
+                                        ' stops the walk. For example, row level 2 and entry level
+                                        ' 4 gives a limit of 2, so segments 0, 1 and 2 are
+                                        ' appended. When there are too
                                         ' few segments, the markers are stripped and the whole
                                         ' text is appended instead. A non-numeric level throws,
                                         ' and the handler ends without a message.
-                                        If UBound(strmessage) >= CInt(XZenkaisoText) - CInt(ZenkaisoText) - 1 Then
-                                            For SInx = 0 To CInt(XZenkaisoText) - CInt(ZenkaisoText) - 1
+                                        If UBound(strmessage) >= CInt(XZenkaisoText) - CInt(ZenkaisoText) Then
+                                            For SInx = 0 To CInt(XZenkaisoText) - CInt(ZenkaisoText)
                                                 NeiyoSyousai = NeiyoSyousai & strmessage(SInx)
                                             Next
                                             Exit For
@@ -712,8 +712,8 @@ Partial Public Class frmMain
 
                                     If InStr(1, NaiyoTmp, "／■■■／") > 0 Then
                                         strmessage = Split(NaiyoTmp, "／■■■／")
-                                        If UBound(strmessage) >= CInt(XZenkaisoText) - CInt(ZenkaisoText) - 1 Then
-                                            For SInx = 0 To CInt(XZenkaisoText) - CInt(ZenkaisoText) - 1
+                                        If UBound(strmessage) >= CInt(XZenkaisoText) - CInt(ZenkaisoText) Then
+                                            For SInx = 0 To CInt(XZenkaisoText) - CInt(ZenkaisoText)
                                                 NeiyoSyousai = NeiyoSyousai & strmessage(SInx)
                                             Next
                                             Exit For
