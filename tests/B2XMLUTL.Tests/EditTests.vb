@@ -1,0 +1,384 @@
+Imports System.Reflection
+
+''' <summary>Editing the settings of a loaded XML file: the grids' double-clicks, attributes, hierarchy use, names, the replace window.</summary>
+Public Class EditTests
+    Implements IDisposable
+
+    ' 段 rows: 0 doc, 1 sec, 2 title, 3 /title, 4 p, 5 /p, 6 p, 7 /p, 8 /sec, 9 sec, 10 title, 11 /title, 12 p, 13 /p, 14 /sec, 15 /doc; 字 rows: 0 em, 1 /em.
+    Private Const Xml As String = "<?xml version=""1.0"" encoding=""UTF-8""?>" & vbLf & "<doc>" & vbLf &
+        "<sec id=""1""><title>One</title><p>Hello <em lang=""en"">big</em> world</p><p>Second</p></sec>" & vbLf &
+        "<sec id=""2""><title>Two</title><p>Third</p></sec>" & vbLf & "</doc>" & vbLf
+
+    Private Const Sty As String = "PARA 見出し {" & vbLf & "NEXT 本文" & vbLf & "}" & vbLf & "STYLE 太字 {" & vbLf & "}" & vbLf & "MACRO ruby(a,b) {" & vbLf & "}" & vbLf
+
+    ''' <summary>Leaves no replace window and the hierarchy button as a new start finds it.</summary>
+    Public Sub Dispose() Implements IDisposable.Dispose
+        OnUi(Sub()
+                 If g_ReplaceFormFlG Then g_frmRep.Close()
+                 Main.UsedButton.Text = g_PUSHName
+             End Sub)
+    End Sub
+
+    ''' <summary>Loads the test XML through File > New; returns its folder.</summary>
+    Private Shared Function Load() As String
+        Dim Folder As String = NewFolder()
+        Dim XmlFile As String = WriteText(Folder, "doc.xml", Xml)
+        OnUi(Sub()
+                 StartMain()
+                 ' On screen the tab control has its window; Mono raises SelectedIndexChanged only then.
+                 Main.TabControl.Handle.ToString()
+             End Sub)
+        Assert.Empty(WithAnswers(Sub() Handler(Main, "NewMenu_Click", Main.OpenFileDialog), XmlFile))
+        Return Folder
+    End Function
+
+    ''' <summary>Runs a private handler of Target; a file dialog it uses is unmarked when hidden, so TestHost answers it again.</summary>
+    Private Shared Sub Handler(ByVal Target As Object, ByVal Name As String, Optional ByVal Dialog As CommonDialog = Nothing, Optional ByVal E As EventArgs = Nothing)
+        If Dialog IsNot Nothing Then
+            Dim F As Form = CType(GetType(CommonDialog).GetField("form", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(Dialog), Form)
+            F.Tag = Nothing
+            RemoveHandler F.VisibleChanged, AddressOf Unanswer
+            AddHandler F.VisibleChanged, AddressOf Unanswer
+        End If
+        Target.GetType().GetMethod(Name, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(Target, {Target, If(E, EventArgs.Empty)})
+    End Sub
+
+    Private Shared Sub Unanswer(ByVal sender As Object, ByVal e As EventArgs)
+        If Not CType(sender, Form).Visible Then CType(sender, Form).Tag = Nothing
+    End Sub
+
+    Private Shared Sub DoubleClick(ByVal Grid As String, ByVal Col As Integer, ByVal Row As Integer)
+        Handler(Main, Grid & "DGV_CellDoubleClick", E:=New DataGridViewCellEventArgs(Col, Row))
+    End Sub
+
+    ''' <summary>Selects the 階層利用 cell of Row and presses a button of the 段 tab.</summary>
+    Private Shared Sub Press(ByVal Row As Integer, Optional ByVal Button As String = "UsedButton")
+        Main.DanDGV.CurrentCell = Main.DanDGV(3, Row)
+        Handler(Main, Button & "_Click")
+    End Sub
+
+    ''' <summary>Runs Act on form T once it shows (inside WithAnswers).</summary>
+    Private Shared Sub WhenShown(Of T As Form)(ByVal Act As Action(Of T))
+        Dim Tick As New System.Windows.Forms.Timer() With {.Interval = 50}
+        AddHandler Tick.Tick, Sub()
+                                  Dim F As T = Application.OpenForms.OfType(Of T)().FirstOrDefault(Function(X) X.Visible)
+                                  If F Is Nothing Then Return
+                                  Tick.Dispose()
+                                  Act(F)
+                              End Sub
+        Tick.Start()
+    End Sub
+
+    ''' <summary>Column Col of grid 0 (基本), 1 (段) or 2 (字), full-width indents trimmed.</summary>
+    Private Shared Function Col(ByVal Tab As Integer, ByVal C As Integer) As String()
+        Dim Result As String() = Nothing
+        OnUi(Sub() Result = {Main.BaseDGV, Main.DanDGV, Main.JiDGV}(Tab).Rows.Cast(Of DataGridViewRow).Select(Function(R) Convert.ToString(R.Cells(C).Value).Trim("　"c)).ToArray())
+        Return Result
+    End Function
+
+    Private Shared Function Used() As String()
+        Return Col(1, 3)
+    End Function
+
+    Private Shared Function Names() As String()
+        Return g_ALLKaisoNAMEList.Cast(Of String).ToArray()
+    End Function
+
+    <Fact>
+    Public Sub BaseGridTogglesKindAndEndTagAndTheOtherGridsFollow()
+        Load()
+        Assert.Empty(WithAnswers(Sub()
+                                     DoubleClick("Base", 1, 2)
+                                     DoubleClick("Base", 2, 3)
+                                     Main.TabControl.SelectedIndex = 1
+                                 End Sub))
+        Assert.Equal({"段", "段", "字", "段", "字"}, Col(0, 1))
+        Assert.Equal({"必須", "必須", "必須", "省略可", "必須"}, Col(0, 2))
+        Assert.Equal({"- doc", "- sec", "p", "p", "/sec", "- sec", "p", "/sec", "/doc"}, Col(1, 0))
+        OnUi(Sub() Main.TabControl.SelectedIndex = 2)
+        Assert.Equal({"title", "/title", "em", "/em", "title", "/title"}, Col(2, 0))
+        ' Back again; a tag with a hierarchy mark stays 段, with F_ErrCheck_Kihon's message.
+        Dim Shown As List(Of String) = WithAnswers(Sub()
+                                                       DoubleClick("Base", 1, 2)
+                                                       DoubleClick("Base", 2, 3)
+                                                       Main.TabControl.SelectedIndex = 1
+                                                       Press(1) : Press(8)
+                                                       DoubleClick("Base", 1, 1)
+                                                       Main.TabControl.SelectedIndex = 2
+                                                   End Sub)
+        Assert.StartsWith("「sec」は、階層利用の開始マーク「▼」", Assert.Single(Shown))
+        Assert.Equal({"段", "段", "段", "段", "字"}, Col(0, 1))
+        Assert.Equal({"em", "/em"}, Col(2, 0))
+        Assert.Equal(16, Col(1, 0).Length)
+    End Sub
+
+    <Fact>
+    Public Sub DanGridDoubleClicksFoldShowTextTickAttributesAndMarkHierarchy()
+        Load()
+        Dim Items As String() = Nothing
+        Dim Shown As List(Of String) = WithAnswers(Sub()
+                                                       Main.TabControl.SelectedIndex = 1
+                                                       DoubleClick("Dan", 0, 1)
+                                                   End Sub)
+        Assert.Equal({"- doc", "+ sec", "- sec", "title", "/title", "p", "/p", "/sec", "/doc"}, Col(1, 0))
+        Assert.Equal({"×", "－", "×", "×", "×", "×", "×", "×", "×"}, Used())
+        Shown = WithAnswers(Sub()
+                                DoubleClick("Dan", 0, 1)
+                                DoubleClick("Dan", 1, 2)
+                                DoubleClick("Dan", 1, 4)
+                                WhenShown(Of frmAttri)(Sub(F)
+                                                           Items = F.Attri_CheckList.Items.Cast(Of String).ToArray()
+                                                           F.Attri_CheckList.SetItemChecked(0, True)
+                                                           F.SetButton.PerformClick()
+                                                       End Sub)
+                                DoubleClick("Dan", 2, 1)
+                                Main.DanDGV.CurrentCell = Main.DanDGV(3, 4)
+                                DoubleClick("Dan", 3, 4)
+                            End Sub)
+        Assert.Equal(16, Col(1, 0).Length)
+        ' The text of an element goes on after its inline child.
+        Assert.Equal({"One", "Hello big world"}, Shown)
+        Assert.Equal({"id=""1"""}, Items)
+        Assert.Equal({"－", "id=""1""", "－", "－", "－"}, Col(1, 2).Take(5))
+        Assert.Equal("id=""1""", g_XMLData(1).F7_Zokusei)
+        Assert.Equal("○", Used()(4))
+        OnUi(Sub() Assert.Equal("階層終了", Main.UsedButton.Text))
+    End Sub
+
+    <Fact>
+    Public Sub JiGridDoubleClicksShowTextAndTickAttributes()
+        Load()
+        Dim Items As String() = Nothing
+        Dim Shown As List(Of String) = WithAnswers(Sub()
+                                                       Main.TabControl.SelectedIndex = 2
+                                                       DoubleClick("Ji", 1, 0)
+                                                       WhenShown(Of frmAttri)(Sub(F)
+                                                                                  Items = F.Attri_CheckList.Items.Cast(Of String).ToArray()
+                                                                                  F.Attri_CheckList.SetItemChecked(0, True)
+                                                                                  F.SetButton.PerformClick()
+                                                                              End Sub)
+                                                       DoubleClick("Ji", 2, 0)
+                                                   End Sub)
+        Assert.Equal({"big"}, Shown)
+        Assert.Equal({"lang=""en"""}, Items)
+        Assert.Equal({"lang=""en""", "－"}, Col(2, 2))
+        Assert.Equal("lang=""en""", g_XMLData(g_JINo(0)).F7_Zokusei)
+    End Sub
+
+    <Fact>
+    Public Sub StartAndEndMarkANamedRangeAndItsLikes()
+        Load()
+        Assert.Empty(WithAnswers(Sub()
+                                     Main.TabControl.SelectedIndex = 1
+                                     Press(4)
+                                     Assert.Equal("階層終了", Main.UsedButton.Text)
+                                     Press(7)
+                                 End Sub))
+        OnUi(Sub() Assert.Equal("利用する", Main.UsedButton.Text))
+        Assert.Equal({"×", "×", "×", "×", "×(▼p)", "p", "p", "p(▲p)", "×", "×", "×", "×", "×(▼p)", "p(▲p)", "×", "×"}, Used())
+        Assert.Equal({"p"}, Names())
+        Assert.Equal("(p)", g_XMLData(g_DanNo(7)).F17_KaisoName)
+        Assert.Empty(WithAnswers(Sub()
+                                     Press(2) : Press(3)
+                                 End Sub))
+        Assert.Equal({"×(▼title)", "title(▲title)"}, Used().Skip(2).Take(2))
+        Assert.Equal({"×(▼title)", "title(▲title)"}, Used().Skip(10).Take(2))
+        Assert.Equal({"p", "title"}, Names())
+    End Sub
+
+    <Fact>
+    Public Sub HierarchyRefusals()
+        Load()
+        Dim Shown As List(Of String) = WithAnswers(Sub()
+                                                       Main.TabControl.SelectedIndex = 1
+                                                       Press(0)
+                                                       Press(2) : Press(2)
+                                                       Press(2, "UnUsedButton")
+                                                       DoubleClick("Dan", 0, 1)
+                                                       Press(1)
+                                                       DoubleClick("Dan", 0, 1)
+                                                       Main.DanDGV.CurrentCell = Main.DanDGV(3, 2)
+                                                       Main.DanDGV(3, 3).Selected = True
+                                                       Handler(Main, "UsedButton_Click")
+                                                   End Sub)
+        Assert.Equal({"ルートは階層指定できません。", "階層利用の開始と終了を同じ位置に設定できません。",
+                      "ツリーが閉じられているタグの階層利用は設定できません。", "複数セルは処理できません。" & vbCrLf & "１つだけ選択してください。"}, Shown)
+        Assert.All(Used(), Sub(U) Assert.Equal("×", U))
+        Assert.Empty(Names())
+    End Sub
+
+    <Fact>
+    Public Sub UnusedCancelsAStartOrRemovesARowOrAName()
+        Load()
+        Assert.Empty(WithAnswers(Sub()
+                                     Main.TabControl.SelectedIndex = 1
+                                     Press(2)
+                                     Press(2, "UnUsedButton")
+                                     Assert.Equal("利用する", Main.UsedButton.Text)
+                                 End Sub))
+        Assert.Equal("×", Used()(2))
+        Assert.Empty(WithAnswers(Sub()
+                                     Press(4) : Press(7)
+                                     Press(5, "UnUsedButton")
+                                 End Sub))
+        Assert.Equal({"×(▼p)", "×", "p", "p(▲p)"}, Used().Skip(4).Take(4))
+        Dim Shown As List(Of String) = WithAnswers(Sub() Press(4, "UnUsedButton"), DialogResult.Yes)
+        Assert.StartsWith("「p」の階層利用を全て""利用しない""にしますか？", Assert.Single(Shown))
+        Assert.All(Used(), Sub(U) Assert.Equal("×", U))
+        Assert.All(g_XMLData, Sub(D) Assert.Equal("", D.F17_KaisoName & ""))
+        Assert.Empty(Names())
+    End Sub
+
+    <Fact>
+    Public Sub RenameRefusesUsedNamesAndBlockedCharacters()
+        Load()
+        Dim Combo As String() = Nothing
+        Dim Keys As New List(Of Integer)
+        Dim Shown As List(Of String) = WithAnswers(Sub()
+                                                       Main.TabControl.SelectedIndex = 1
+                                                       Press(4) : Press(7) : Press(2) : Press(3)
+                                                       Press(0, "CNameButton")
+                                                       Main.DanDGV.CurrentCell = Main.DanDGV(5, 4)
+                                                       Handler(Main, "CNameButton_Click")
+                                                       WhenShown(Of frmKaiName)(Sub(F)
+                                                                                    Combo = F.KaisoTaisyoCombo.Items.Cast(Of String).ToArray()
+                                                                                    For Each C As Char In "(▼ p"
+                                                                                        Dim E As New KeyPressEventArgs(C)
+                                                                                        Handler(F, "KaisoNewNameText_KeyPress", E:=E)
+                                                                                        Keys.Add(AscW(E.KeyChar))
+                                                                                    Next
+                                                                                    F.SetButton.PerformClick()
+                                                                                    F.KaisoNewNameText.Text = "title"
+                                                                                    F.SetButton.PerformClick()
+                                                                                    F.KaisoNewNameText.Text = "para"
+                                                                                    F.SetButton.PerformClick()
+                                                                                End Sub)
+                                                       Press(4, "CNameButton")
+                                                   End Sub)
+        Assert.Equal({"「×」の階層名は変更できません。", "階層利用以外の列を選択している場合は、階層名の変更はできません。" & vbCrLf & "階層利用の列を選択してください。",
+                      """(""は使用できません。", """▼""は使用できません。", """スペース""は使用できません。",
+                      "変更後の階層名が指定されていません。", "既に使用されている階層名には変更できません。"}, Shown)
+        Assert.Equal({"p"}, Combo)
+        Assert.Equal({0, 0, 0, AscW("p"c)}, Keys)
+        Assert.Equal({"×(▼para)", "para", "para", "para(▲para)"}, Used().Skip(4).Take(4))
+        Assert.Equal({"×(▼para)", "para(▲para)"}, Used().Skip(12).Take(2))
+        Assert.Equal("(para)", g_XMLData(g_DanNo(7)).F17_KaisoName)
+        Assert.Equal({"title", "para"}, Names())
+    End Sub
+
+    <Fact>
+    Public Sub ReplaceWindowListsStylesAndInsertsItems()
+        Dim Folder As String = Load()
+        Dim StyFile As String = WriteText(Folder, "a.sty", Sty)
+        Dim DocFile As String = WriteText(Folder, "a.mcd", "本文" & vbLf & Sty.Replace("見出し", "題").Replace("太字", "斜体") & "終わり" & vbLf)
+        Dim Mcl As String = g_MYBasePath.Replace("\", "/") & "MCL一覧.txt"
+        File.WriteAllText(Mcl, "<C br>" & vbLf & vbLf & "<C np>" & vbLf)
+        Dim Lists As New List(Of String)
+        Try
+            Assert.Empty(WithAnswers(Sub()
+                                         F_LoadMCLFile()
+                                         Main.TabControl.SelectedIndex = 1
+                                         For Each Chosen As String In {StyFile, DocFile}
+                                             Handler(g_frmRep, "AbstButton_Click", g_frmRep.OpenFileDialog)
+                                             For I As Integer = 0 To 3
+                                                 g_frmRep.LeftComboBox.SelectedIndex = I
+                                                 Lists.Add(String.Join(",", g_frmRep.LeftListBox.Items.Cast(Of String)))
+                                             Next
+                                         Next
+                                         With g_frmRep
+                                             .ReplaceTextBox.Text = ""
+                                             .LeftComboBox.SelectedIndex = 0 : .LeftListBox.SelectedIndex = 4 : .LeftDownButton.PerformClick()
+                                             .RightComboBox.SelectedIndex = 3 : .RightListBox.SelectedIndex = 1
+                                             Handler(g_frmRep, "RightListBox_DoubleClick")
+                                             Main.DanDGV.CurrentCell = Main.DanDGV(5, 1)
+                                             .ZokuseiButton.PerformClick() : .ZokuCommentButton.PerformClick()
+                                             Main.DanDGV.CurrentCell = Main.DanDGV(5, 2)
+                                             .MojiButton.PerformClick()
+                                         End With
+                                     End Sub, StyFile, DocFile))
+        Finally
+            File.Delete(Mcl)
+            OnUi(AddressOf F_LoadMCLFile)
+        End Try
+        Dim Mc As String = "<C br>,<C np>,<C >"
+        Assert.Equal({"<""標準"">,<""小組終了"">,<""組替え終了"">,<""組替え区切り"">,<""見出し"">", "<S 太字>", "<M ruby a,b>", Mc,
+                      "<""標準"">,<""小組終了"">,<""組替え終了"">,<""組替え区切り"">,<""題"">", "<S 斜体>", "<M ruby a,b>", Mc}, Lists)
+        OnUi(Sub() Assert.Equal("<""題""><C np>$ATTRVAL[sec/id]$ATTRS$1", g_frmRep.ReplaceTextBox.Text))
+    End Sub
+
+    <Fact>
+    Public Sub ReplaceWindowSetsReleasesAndMarksOutOfScope()
+        Load()
+        Dim Shown As List(Of String) = WithAnswers(Sub()
+                                                       Main.TabControl.SelectedIndex = 1
+                                                       g_frmRep.ReplaceTextBox.Text = "<""H"">$1"
+                                                       Main.DanDGV.CurrentCell = Main.DanDGV(5, 2)
+                                                       g_frmRep.SetUpButton.PerformClick()
+                                                       g_frmRep.OutSubjectButton.PerformClick()
+                                                       Main.DanDGV.CurrentCell = Main.DanDGV(5, 4)
+                                                       Main.DanDGV(5, 5).Selected = True
+                                                       g_frmRep.SetUpButton.PerformClick()
+                                                       Main.DanDGV.CurrentCell = Main.DanDGV(5, 10)
+                                                       g_frmRep.ReplaceTextBox.Text = "<""T"">$1"
+                                                       g_frmRep.SetUpButton.PerformClick()
+                                                   End Sub, DialogResult.Yes)
+        Assert.Equal({"設定済みのタグを上書きしますか？"}, Shown)
+        ' Both titles take the rule, every p with its end tag becomes a block.
+        Assert.Equal({"", "", "<""T"">$1", "", "【×】対象外", "↑", "【×】対象外", "↑", "", "", "<""T"">$1", "", "【×】対象外", "↑", "", ""}, Col(1, 5))
+        Assert.Equal({"－", "●", "○", "●", "○"}, Col(1, 4).Skip(3).Take(5))
+        Assert.Empty(WithAnswers(Sub()
+                                     Main.DanDGV.CurrentCell = Main.DanDGV(5, 13)
+                                     g_frmRep.ReleaseButton.PerformClick()
+                                     Main.DanDGV.CurrentCell = Main.DanDGV(5, 2)
+                                     g_frmRep.ReleaseButton.PerformClick()
+                                     Main.TabControl.SelectedIndex = 2
+                                     g_frmRep.ReplaceTextBox.Text = "<S B>$1"
+                                     Main.JiDGV.CurrentCell = Main.JiDGV(4, 0)
+                                     g_frmRep.SetUpButton.PerformClick()
+                                 End Sub))
+        Assert.All(Col(1, 5), Sub(R) Assert.Equal("", R))
+        Assert.All(Col(1, 4), Sub(B) Assert.Equal("－", B))
+        Assert.Equal({"<S B>$1", ""}, Col(2, 4))
+    End Sub
+
+    <Fact>
+    Public Sub SavedTableCarriesTheRulesAndOpenBringsThemBack()
+        Dim Folder As String = Load()
+        Dim B2x As String = Path.Combine(Folder, "t.b2x")
+        Dim Shown As List(Of String) = WithAnswers(Sub()
+                                                       Main.TabControl.SelectedIndex = 1
+                                                       WhenShown(Of frmAttri)(Sub(F)
+                                                                                  F.Attri_CheckList.SetItemChecked(0, True)
+                                                                                  F.SetButton.PerformClick()
+                                                                              End Sub)
+                                                       DoubleClick("Dan", 2, 9)
+                                                       Press(1) : Press(8)
+                                                       For Each Rule In {New With {.Row = 2, .Text = "<""H"">$1"}, New With {.Row = 9, .Text = "<""S"">$ATTRVAL[sec/id]"}, New With {.Row = 4, .Text = g_TAISYOGAI}}
+                                                           g_frmRep.ReplaceTextBox.Text = Rule.Text
+                                                           Main.DanDGV.CurrentCell = Main.DanDGV(5, Rule.Row)
+                                                           g_frmRep.SetUpButton.PerformClick()
+                                                       Next
+                                                       Main.TabControl.SelectedIndex = 2
+                                                       g_frmRep.ReplaceTextBox.Text = "<S B>$1"
+                                                       Main.JiDGV.CurrentCell = Main.JiDGV(4, 0)
+                                                       g_frmRep.SetUpButton.PerformClick()
+                                                   End Sub)
+        Assert.Empty(Shown)
+        Dim Before As String()() = {Col(1, 2), Col(1, 3), Col(1, 5), Col(2, 4)}
+        Shown = WithAnswers(Sub() Handler(Main, "SaveMenu_Click", Main.SaveFileDialog), DialogResult.Yes, B2x)
+        Assert.StartsWith("テーブルを保存しました。", Shown.Last())
+        Dim Table As String() = File.ReadAllLines(B2x)
+        Assert.Contains("<""sec""><M sec> : { pushContext sec }", Table)
+        Assert.Contains("<""sec""><M sec id=""2""> : <""S"">$ATTRVAL[sec/id]", Table)
+        Assert.Contains("/ sec / <""title""><M title>$1 : <""H"">$1", Table)
+        Assert.Contains("#/ sec / <""p""><M p>$1 : 【×】対象外", Table)
+        Assert.Contains("/ sec / <""sec_end""><M sec_end> : { popContext }", Table)
+        Assert.Contains("<M em>$1 : <S B>$1", Table)
+        Shown = WithAnswers(Sub()
+                                Handler(Main, "OpenMenu_Click", Main.OpenFileDialog)
+                                Main.TabControl.SelectedIndex = 1
+                            End Sub, DialogResult.No, B2x, Path.Combine(Folder, "doc.xml"))
+        Assert.Equal({"現在設定中の内容を保存しますか？"}, Shown)
+        Assert.Equal(Before, {Col(1, 2), Col(1, 3), Col(1, 5), Col(2, 4)})
+    End Sub
+End Class
