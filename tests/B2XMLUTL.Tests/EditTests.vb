@@ -57,6 +57,13 @@ Public Class EditTests
         Handler(Main, Button & "_Click")
     End Sub
 
+    ''' <summary>Types Text into Box, a character message each, as the keyboard does.</summary>
+    Private Shared Sub Type(ByVal Box As TextBox, ByVal Text As String)
+        For Each C As Char In Text
+            GetType(TextBox).GetMethod("WndProc", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(Box, {Message.Create(Box.Handle, &H102, New IntPtr(AscW(C)), IntPtr.Zero)})
+        Next
+    End Sub
+
     ''' <summary>Runs Act on form T once it shows (inside WithAnswers).</summary>
     Private Shared Sub WhenShown(Of T As Form)(ByVal Act As Action(Of T))
         Dim Tick As New System.Windows.Forms.Timer() With {.Interval = 50}
@@ -87,54 +94,64 @@ Public Class EditTests
     <Fact>
     Public Sub BaseGridTogglesKindAndEndTagAndTheOtherGridsFollow()
         Load()
-        Assert.Empty(WithAnswers(Sub()
-                                     DoubleClick("Base", 1, 2)
-                                     DoubleClick("Base", 2, 3)
-                                     Main.TabControl.SelectedIndex = 1
-                                 End Sub))
+        Assert.Empty(WithAnswers(
+            Sub()
+                DoubleClick("Base", 1, 2)
+                DoubleClick("Base", 2, 3)
+                Main.TabControl.SelectedIndex = 1
+                Assert.True(g_frmRep.Visible)
+            End Sub))
         Assert.Equal({"段", "段", "字", "段", "字"}, Col(0, 1))
         Assert.Equal({"必須", "必須", "必須", "省略可", "必須"}, Col(0, 2))
         Assert.Equal({"- doc", "- sec", "p", "p", "/sec", "- sec", "p", "/sec", "/doc"}, Col(1, 0))
         OnUi(Sub() Main.TabControl.SelectedIndex = 2)
         Assert.Equal({"title", "/title", "em", "/em", "title", "/title"}, Col(2, 0))
         ' Back again; a tag with a hierarchy mark stays 段, with F_ErrCheck_Kihon's message.
-        Dim Shown As List(Of String) = WithAnswers(Sub()
-                                                       DoubleClick("Base", 1, 2)
-                                                       DoubleClick("Base", 2, 3)
-                                                       Main.TabControl.SelectedIndex = 1
-                                                       Press(1) : Press(8)
-                                                       DoubleClick("Base", 1, 1)
-                                                       Main.TabControl.SelectedIndex = 2
-                                                   End Sub)
+        Dim Shown As List(Of String) = WithAnswers(
+            Sub()
+                DoubleClick("Base", 1, 2)
+                DoubleClick("Base", 2, 3)
+                Main.TabControl.SelectedIndex = 1
+                Press(1) : Press(8)
+                DoubleClick("Base", 1, 1)
+                Main.TabControl.SelectedIndex = 2
+            End Sub)
         Assert.StartsWith("「sec」は、階層利用の開始マーク「▼」", Assert.Single(Shown))
         Assert.Equal({"段", "段", "段", "段", "字"}, Col(0, 1))
         Assert.Equal({"em", "/em"}, Col(2, 0))
         Assert.Equal(16, Col(1, 0).Length)
+        OnUi(Sub()
+                 Main.TabControl.SelectedIndex = 0
+                 Assert.False(g_frmRep.Visible)
+             End Sub)
     End Sub
 
     <Fact>
     Public Sub DanGridDoubleClicksFoldShowTextTickAttributesAndMarkHierarchy()
         Load()
         Dim Items As String() = Nothing
-        Dim Shown As List(Of String) = WithAnswers(Sub()
-                                                       Main.TabControl.SelectedIndex = 1
-                                                       DoubleClick("Dan", 0, 1)
-                                                   End Sub)
+        Assert.Empty(WithAnswers(
+            Sub()
+                Main.TabControl.SelectedIndex = 1
+                DoubleClick("Dan", 0, 1)
+            End Sub))
         Assert.Equal({"- doc", "+ sec", "- sec", "title", "/title", "p", "/p", "/sec", "/doc"}, Col(1, 0))
         Assert.Equal({"×", "－", "×", "×", "×", "×", "×", "×", "×"}, Used())
-        Shown = WithAnswers(Sub()
-                                DoubleClick("Dan", 0, 1)
-                                DoubleClick("Dan", 1, 2)
-                                DoubleClick("Dan", 1, 4)
-                                WhenShown(Of frmAttri)(Sub(F)
-                                                           Items = F.Attri_CheckList.Items.Cast(Of String).ToArray()
-                                                           F.Attri_CheckList.SetItemChecked(0, True)
-                                                           F.SetButton.PerformClick()
-                                                       End Sub)
-                                DoubleClick("Dan", 2, 1)
-                                Main.DanDGV.CurrentCell = Main.DanDGV(3, 4)
-                                DoubleClick("Dan", 3, 4)
-                            End Sub)
+        Dim Shown As List(Of String) = WithAnswers(
+            Sub()
+                DoubleClick("Dan", 0, 1)
+                DoubleClick("Dan", 1, 2)
+                DoubleClick("Dan", 1, 4)
+                WhenShown(Of frmAttri)(
+                    Sub(F)
+                        Items = F.Attri_CheckList.Items.Cast(Of String).ToArray()
+                        F.Attri_CheckList.SetItemChecked(0, True)
+                        F.SetButton.PerformClick()
+                    End Sub)
+                DoubleClick("Dan", 2, 1)
+                Main.DanDGV.CurrentCell = Main.DanDGV(3, 4)
+                DoubleClick("Dan", 3, 4)
+            End Sub)
         Assert.Equal(16, Col(1, 0).Length)
         ' The text of an element goes on after its inline child.
         Assert.Equal({"One", "Hello big world"}, Shown)
@@ -149,16 +166,18 @@ Public Class EditTests
     Public Sub JiGridDoubleClicksShowTextAndTickAttributes()
         Load()
         Dim Items As String() = Nothing
-        Dim Shown As List(Of String) = WithAnswers(Sub()
-                                                       Main.TabControl.SelectedIndex = 2
-                                                       DoubleClick("Ji", 1, 0)
-                                                       WhenShown(Of frmAttri)(Sub(F)
-                                                                                  Items = F.Attri_CheckList.Items.Cast(Of String).ToArray()
-                                                                                  F.Attri_CheckList.SetItemChecked(0, True)
-                                                                                  F.SetButton.PerformClick()
-                                                                              End Sub)
-                                                       DoubleClick("Ji", 2, 0)
-                                                   End Sub)
+        Dim Shown As List(Of String) = WithAnswers(
+            Sub()
+                Main.TabControl.SelectedIndex = 2
+                DoubleClick("Ji", 1, 0)
+                WhenShown(Of frmAttri)(
+                    Sub(F)
+                        Items = F.Attri_CheckList.Items.Cast(Of String).ToArray()
+                        F.Attri_CheckList.SetItemChecked(0, True)
+                        F.SetButton.PerformClick()
+                    End Sub)
+                DoubleClick("Ji", 2, 0)
+            End Sub)
         Assert.Equal({"big"}, Shown)
         Assert.Equal({"lang=""en"""}, Items)
         Assert.Equal({"lang=""en""", "－"}, Col(2, 2))
@@ -168,19 +187,21 @@ Public Class EditTests
     <Fact>
     Public Sub StartAndEndMarkANamedRangeAndItsLikes()
         Load()
-        Assert.Empty(WithAnswers(Sub()
-                                     Main.TabControl.SelectedIndex = 1
-                                     Press(4)
-                                     Assert.Equal("階層終了", Main.UsedButton.Text)
-                                     Press(7)
-                                 End Sub))
-        OnUi(Sub() Assert.Equal("利用する", Main.UsedButton.Text))
+        Assert.Empty(WithAnswers(
+            Sub()
+                Main.TabControl.SelectedIndex = 1
+                Press(4)
+                Assert.Equal("階層終了", Main.UsedButton.Text)
+                Press(7)
+                Assert.Equal("利用する", Main.UsedButton.Text)
+            End Sub))
         Assert.Equal({"×", "×", "×", "×", "×(▼p)", "p", "p", "p(▲p)", "×", "×", "×", "×", "×(▼p)", "p(▲p)", "×", "×"}, Used())
         Assert.Equal({"p"}, Names())
         Assert.Equal("(p)", g_XMLData(g_DanNo(7)).F17_KaisoName)
-        Assert.Empty(WithAnswers(Sub()
-                                     Press(2) : Press(3)
-                                 End Sub))
+        Assert.Empty(WithAnswers(
+            Sub()
+                Press(2) : Press(3)
+            End Sub))
         Assert.Equal({"×(▼title)", "title(▲title)"}, Used().Skip(2).Take(2))
         Assert.Equal({"×(▼title)", "title(▲title)"}, Used().Skip(10).Take(2))
         Assert.Equal({"p", "title"}, Names())
@@ -189,18 +210,19 @@ Public Class EditTests
     <Fact>
     Public Sub HierarchyRefusals()
         Load()
-        Dim Shown As List(Of String) = WithAnswers(Sub()
-                                                       Main.TabControl.SelectedIndex = 1
-                                                       Press(0)
-                                                       Press(2) : Press(2)
-                                                       Press(2, "UnUsedButton")
-                                                       DoubleClick("Dan", 0, 1)
-                                                       Press(1)
-                                                       DoubleClick("Dan", 0, 1)
-                                                       Main.DanDGV.CurrentCell = Main.DanDGV(3, 2)
-                                                       Main.DanDGV(3, 3).Selected = True
-                                                       Handler(Main, "UsedButton_Click")
-                                                   End Sub)
+        Dim Shown As List(Of String) = WithAnswers(
+            Sub()
+                Main.TabControl.SelectedIndex = 1
+                Press(0)
+                Press(2) : Press(2)
+                Press(2, "UnUsedButton")
+                DoubleClick("Dan", 0, 1)
+                Press(1)
+                DoubleClick("Dan", 0, 1)
+                Main.DanDGV.CurrentCell = Main.DanDGV(3, 2)
+                Main.DanDGV(3, 3).Selected = True
+                Handler(Main, "UsedButton_Click")
+            End Sub)
         Assert.Equal({"ルートは階層指定できません。", "階層利用の開始と終了を同じ位置に設定できません。",
                       "ツリーが閉じられているタグの階層利用は設定できません。", "複数セルは処理できません。" & vbCrLf & "１つだけ選択してください。"}, Shown)
         Assert.All(Used(), Sub(U) Assert.Equal("×", U))
@@ -210,17 +232,19 @@ Public Class EditTests
     <Fact>
     Public Sub UnusedCancelsAStartOrRemovesARowOrAName()
         Load()
-        Assert.Empty(WithAnswers(Sub()
-                                     Main.TabControl.SelectedIndex = 1
-                                     Press(2)
-                                     Press(2, "UnUsedButton")
-                                     Assert.Equal("利用する", Main.UsedButton.Text)
-                                 End Sub))
+        Assert.Empty(WithAnswers(
+            Sub()
+                Main.TabControl.SelectedIndex = 1
+                Press(2)
+                Press(2, "UnUsedButton")
+                Assert.Equal("利用する", Main.UsedButton.Text)
+            End Sub))
         Assert.Equal("×", Used()(2))
-        Assert.Empty(WithAnswers(Sub()
-                                     Press(4) : Press(7)
-                                     Press(5, "UnUsedButton")
-                                 End Sub))
+        Assert.Empty(WithAnswers(
+            Sub()
+                Press(4) : Press(7)
+                Press(5, "UnUsedButton")
+            End Sub))
         Assert.Equal({"×(▼p)", "×", "p", "p(▲p)"}, Used().Skip(4).Take(4))
         Dim Shown As List(Of String) = WithAnswers(Sub() Press(4, "UnUsedButton"), DialogResult.Yes)
         Assert.StartsWith("「p」の階層利用を全て""利用しない""にしますか？", Assert.Single(Shown))
@@ -233,33 +257,33 @@ Public Class EditTests
     Public Sub RenameRefusesUsedNamesAndBlockedCharacters()
         Load()
         Dim Combo As String() = Nothing
-        Dim Keys As New List(Of Integer)
-        Dim Shown As List(Of String) = WithAnswers(Sub()
-                                                       Main.TabControl.SelectedIndex = 1
-                                                       Press(4) : Press(7) : Press(2) : Press(3)
-                                                       Press(0, "CNameButton")
-                                                       Main.DanDGV.CurrentCell = Main.DanDGV(5, 4)
-                                                       Handler(Main, "CNameButton_Click")
-                                                       WhenShown(Of frmKaiName)(Sub(F)
-                                                                                    Combo = F.KaisoTaisyoCombo.Items.Cast(Of String).ToArray()
-                                                                                    For Each C As Char In "(▼ p"
-                                                                                        Dim E As New KeyPressEventArgs(C)
-                                                                                        Handler(F, "KaisoNewNameText_KeyPress", E:=E)
-                                                                                        Keys.Add(AscW(E.KeyChar))
-                                                                                    Next
-                                                                                    F.SetButton.PerformClick()
-                                                                                    F.KaisoNewNameText.Text = "title"
-                                                                                    F.SetButton.PerformClick()
-                                                                                    F.KaisoNewNameText.Text = "para"
-                                                                                    F.SetButton.PerformClick()
-                                                                                End Sub)
-                                                       Press(4, "CNameButton")
-                                                   End Sub)
+        Dim Typed As String = Nothing
+        Dim Shown As List(Of String) = WithAnswers(
+            Sub()
+                Main.TabControl.SelectedIndex = 1
+                Press(4) : Press(7) : Press(2) : Press(3)
+                Press(0, "CNameButton")
+                Main.DanDGV.CurrentCell = Main.DanDGV(5, 4)
+                Handler(Main, "CNameButton_Click")
+                WhenShown(Of frmKaiName)(
+                    Sub(F)
+                        Combo = F.KaisoTaisyoCombo.Items.Cast(Of String).ToArray()
+                        Type(F.KaisoNewNameText, "(▼ -")
+                        Typed = F.KaisoNewNameText.Text
+                        F.SetButton.PerformClick()
+                        Type(F.KaisoNewNameText, "title")
+                        F.SetButton.PerformClick()
+                        F.KaisoNewNameText.Text = ""
+                        Type(F.KaisoNewNameText, "para")
+                        F.SetButton.PerformClick()
+                    End Sub)
+                Press(4, "CNameButton")
+            End Sub)
         Assert.Equal({"「×」の階層名は変更できません。", "階層利用以外の列を選択している場合は、階層名の変更はできません。" & vbCrLf & "階層利用の列を選択してください。",
-                      """(""は使用できません。", """▼""は使用できません。", """スペース""は使用できません。",
+                      """(""は使用できません。", """▼""は使用できません。", """スペース""は使用できません。", """-""は使用できません。",
                       "変更後の階層名が指定されていません。", "既に使用されている階層名には変更できません。"}, Shown)
         Assert.Equal({"p"}, Combo)
-        Assert.Equal({0, 0, 0, AscW("p"c)}, Keys)
+        Assert.Equal("", Typed)
         Assert.Equal({"×(▼para)", "para", "para", "para(▲para)"}, Used().Skip(4).Take(4))
         Assert.Equal({"×(▼para)", "para(▲para)"}, Used().Skip(12).Take(2))
         Assert.Equal("(para)", g_XMLData(g_DanNo(7)).F17_KaisoName)
@@ -275,27 +299,28 @@ Public Class EditTests
         File.WriteAllText(Mcl, "<C br>" & vbLf & vbLf & "<C np>" & vbLf)
         Dim Lists As New List(Of String)
         Try
-            Assert.Empty(WithAnswers(Sub()
-                                         F_LoadMCLFile()
-                                         Main.TabControl.SelectedIndex = 1
-                                         For Each Chosen As String In {StyFile, DocFile}
-                                             Handler(g_frmRep, "AbstButton_Click", g_frmRep.OpenFileDialog)
-                                             For I As Integer = 0 To 3
-                                                 g_frmRep.LeftComboBox.SelectedIndex = I
-                                                 Lists.Add(String.Join(",", g_frmRep.LeftListBox.Items.Cast(Of String)))
-                                             Next
-                                         Next
-                                         With g_frmRep
-                                             .ReplaceTextBox.Text = ""
-                                             .LeftComboBox.SelectedIndex = 0 : .LeftListBox.SelectedIndex = 4 : .LeftDownButton.PerformClick()
-                                             .RightComboBox.SelectedIndex = 3 : .RightListBox.SelectedIndex = 1
-                                             Handler(g_frmRep, "RightListBox_DoubleClick")
-                                             Main.DanDGV.CurrentCell = Main.DanDGV(5, 1)
-                                             .ZokuseiButton.PerformClick() : .ZokuCommentButton.PerformClick()
-                                             Main.DanDGV.CurrentCell = Main.DanDGV(5, 2)
-                                             .MojiButton.PerformClick()
-                                         End With
-                                     End Sub, StyFile, DocFile))
+            Assert.Empty(WithAnswers(
+                Sub()
+                    F_LoadMCLFile()
+                    Main.TabControl.SelectedIndex = 1
+                    For Each Chosen As String In {StyFile, DocFile}
+                        Handler(g_frmRep, "AbstButton_Click", g_frmRep.OpenFileDialog)
+                        For I As Integer = 0 To 3
+                            g_frmRep.LeftComboBox.SelectedIndex = I
+                            Lists.Add(String.Join(",", g_frmRep.LeftListBox.Items.Cast(Of String)))
+                        Next
+                    Next
+                    With g_frmRep
+                        .ReplaceTextBox.Text = ""
+                        .LeftComboBox.SelectedIndex = 0 : .LeftListBox.SelectedIndex = 4 : .LeftDownButton.PerformClick()
+                        .RightComboBox.SelectedIndex = 3 : .RightListBox.SelectedIndex = 1
+                        Handler(g_frmRep, "RightListBox_DoubleClick")
+                        Main.DanDGV.CurrentCell = Main.DanDGV(5, 1)
+                        .ZokuseiButton.PerformClick() : .ZokuCommentButton.PerformClick()
+                        Main.DanDGV.CurrentCell = Main.DanDGV(5, 2)
+                        .MojiButton.PerformClick()
+                    End With
+                End Sub, StyFile, DocFile))
         Finally
             File.Delete(Mcl)
             OnUi(AddressOf F_LoadMCLFile)
@@ -309,75 +334,80 @@ Public Class EditTests
     <Fact>
     Public Sub ReplaceWindowSetsReleasesAndMarksOutOfScope()
         Load()
-        Dim Shown As List(Of String) = WithAnswers(Sub()
-                                                       Main.TabControl.SelectedIndex = 1
-                                                       g_frmRep.ReplaceTextBox.Text = "<""H"">$1"
-                                                       Main.DanDGV.CurrentCell = Main.DanDGV(5, 2)
-                                                       g_frmRep.SetUpButton.PerformClick()
-                                                       g_frmRep.OutSubjectButton.PerformClick()
-                                                       Main.DanDGV.CurrentCell = Main.DanDGV(5, 4)
-                                                       Main.DanDGV(5, 5).Selected = True
-                                                       g_frmRep.SetUpButton.PerformClick()
-                                                       Main.DanDGV.CurrentCell = Main.DanDGV(5, 10)
-                                                       g_frmRep.ReplaceTextBox.Text = "<""T"">$1"
-                                                       g_frmRep.SetUpButton.PerformClick()
-                                                   End Sub, DialogResult.Yes)
+        Dim Shown As List(Of String) = WithAnswers(
+            Sub()
+                Main.TabControl.SelectedIndex = 1
+                g_frmRep.ReplaceTextBox.Text = "<""H"">$1"
+                Main.DanDGV.CurrentCell = Main.DanDGV(5, 2)
+                g_frmRep.SetUpButton.PerformClick()
+                g_frmRep.OutSubjectButton.PerformClick()
+                Main.DanDGV.CurrentCell = Main.DanDGV(5, 4)
+                Main.DanDGV(5, 5).Selected = True
+                g_frmRep.SetUpButton.PerformClick()
+                Main.DanDGV.CurrentCell = Main.DanDGV(5, 10)
+                g_frmRep.ReplaceTextBox.Text = "<""T"">$1"
+                g_frmRep.SetUpButton.PerformClick()
+            End Sub, DialogResult.Yes)
         Assert.Equal({"設定済みのタグを上書きしますか？"}, Shown)
         ' Both titles take the rule, every p with its end tag becomes a block.
         Assert.Equal({"", "", "<""T"">$1", "", "【×】対象外", "↑", "【×】対象外", "↑", "", "", "<""T"">$1", "", "【×】対象外", "↑", "", ""}, Col(1, 5))
         Assert.Equal({"－", "●", "○", "●", "○"}, Col(1, 4).Skip(3).Take(5))
-        Assert.Empty(WithAnswers(Sub()
-                                     Main.DanDGV.CurrentCell = Main.DanDGV(5, 13)
-                                     g_frmRep.ReleaseButton.PerformClick()
-                                     Main.DanDGV.CurrentCell = Main.DanDGV(5, 2)
-                                     g_frmRep.ReleaseButton.PerformClick()
-                                     Main.TabControl.SelectedIndex = 2
-                                     g_frmRep.ReplaceTextBox.Text = "<S B>$1"
-                                     Main.JiDGV.CurrentCell = Main.JiDGV(4, 0)
-                                     g_frmRep.SetUpButton.PerformClick()
-                                 End Sub))
+        Assert.Empty(WithAnswers(
+            Sub()
+                Main.DanDGV.CurrentCell = Main.DanDGV(5, 13)
+                g_frmRep.ReleaseButton.PerformClick()
+                Main.DanDGV.CurrentCell = Main.DanDGV(5, 2)
+                g_frmRep.ReleaseButton.PerformClick()
+                Main.TabControl.SelectedIndex = 2
+                g_frmRep.ReplaceTextBox.Text = "<S B>$1"
+                Main.JiDGV.CurrentCell = Main.JiDGV(4, 0)
+                Main.JiDGV(4, 1).Selected = True
+                g_frmRep.SetUpButton.PerformClick()
+            End Sub))
         Assert.All(Col(1, 5), Sub(R) Assert.Equal("", R))
         Assert.All(Col(1, 4), Sub(B) Assert.Equal("－", B))
-        Assert.Equal({"<S B>$1", ""}, Col(2, 4))
+        Assert.Equal({"<S B>$1", "↑"}, Col(2, 4))
+        Assert.Equal({"●", "○"}, Col(2, 3))
     End Sub
 
     <Fact>
     Public Sub SavedTableCarriesTheRulesAndOpenBringsThemBack()
         Dim Folder As String = Load()
         Dim B2x As String = Path.Combine(Folder, "t.b2x")
-        Dim Shown As List(Of String) = WithAnswers(Sub()
-                                                       Main.TabControl.SelectedIndex = 1
-                                                       WhenShown(Of frmAttri)(Sub(F)
-                                                                                  F.Attri_CheckList.SetItemChecked(0, True)
-                                                                                  F.SetButton.PerformClick()
-                                                                              End Sub)
-                                                       DoubleClick("Dan", 2, 9)
-                                                       Press(1) : Press(8)
-                                                       For Each Rule In {New With {.Row = 2, .Text = "<""H"">$1"}, New With {.Row = 9, .Text = "<""S"">$ATTRVAL[sec/id]"}, New With {.Row = 4, .Text = g_TAISYOGAI}}
-                                                           g_frmRep.ReplaceTextBox.Text = Rule.Text
-                                                           Main.DanDGV.CurrentCell = Main.DanDGV(5, Rule.Row)
-                                                           g_frmRep.SetUpButton.PerformClick()
-                                                       Next
-                                                       Main.TabControl.SelectedIndex = 2
-                                                       g_frmRep.ReplaceTextBox.Text = "<S B>$1"
-                                                       Main.JiDGV.CurrentCell = Main.JiDGV(4, 0)
-                                                       g_frmRep.SetUpButton.PerformClick()
-                                                   End Sub)
-        Assert.Empty(Shown)
+        Assert.Empty(WithAnswers(
+            Sub()
+                Main.TabControl.SelectedIndex = 1
+                WhenShown(Of frmAttri)(
+                    Sub(F)
+                        F.Attri_CheckList.SetItemChecked(0, True)
+                        F.SetButton.PerformClick()
+                    End Sub)
+                DoubleClick("Dan", 2, 9)
+                Press(1) : Press(8)
+                For Each Rule In {({"2", "<""H"">$1"}), ({"9", "<""S"">$ATTRVAL[sec/id]"}), ({"4", g_TAISYOGAI})}
+                    g_frmRep.ReplaceTextBox.Text = Rule(1)
+                    Main.DanDGV.CurrentCell = Main.DanDGV(5, CInt(Rule(0)))
+                    g_frmRep.SetUpButton.PerformClick()
+                Next
+                Main.TabControl.SelectedIndex = 2
+                g_frmRep.ReplaceTextBox.Text = "<S B>$1"
+                Main.JiDGV.CurrentCell = Main.JiDGV(4, 0)
+                g_frmRep.SetUpButton.PerformClick()
+            End Sub))
         Dim Before As String()() = {Col(1, 2), Col(1, 3), Col(1, 5), Col(2, 4)}
-        Shown = WithAnswers(Sub() Handler(Main, "SaveMenu_Click", Main.SaveFileDialog), DialogResult.Yes, B2x)
+        Dim Shown As List(Of String) = WithAnswers(Sub() Handler(Main, "SaveMenu_Click", Main.SaveFileDialog), DialogResult.Yes, B2x)
         Assert.StartsWith("テーブルを保存しました。", Shown.Last())
         Dim Table As String() = File.ReadAllLines(B2x)
-        Assert.Contains("<""sec""><M sec> : { pushContext sec }", Table)
-        Assert.Contains("<""sec""><M sec id=""2""> : <""S"">$ATTRVAL[sec/id]", Table)
-        Assert.Contains("/ sec / <""title""><M title>$1 : <""H"">$1", Table)
-        Assert.Contains("#/ sec / <""p""><M p>$1 : 【×】対象外", Table)
-        Assert.Contains("/ sec / <""sec_end""><M sec_end> : { popContext }", Table)
-        Assert.Contains("<M em>$1 : <S B>$1", Table)
-        Shown = WithAnswers(Sub()
-                                Handler(Main, "OpenMenu_Click", Main.OpenFileDialog)
-                                Main.TabControl.SelectedIndex = 1
-                            End Sub, DialogResult.No, B2x, Path.Combine(Folder, "doc.xml"))
+        For Each Rule As String In {"<""sec""><M sec> : { pushContext sec }", "<""sec""><M sec id=""2""> : <""S"">$ATTRVAL[sec/id]",
+                                    "/ sec / <""title""><M title>$1 : <""H"">$1", "#/ sec / <""p""><M p>$1 : 【×】対象外",
+                                    "/ sec / <""sec_end""><M sec_end> : { popContext }", "<M em>$1 : <S B>$1"}
+            Assert.Contains(Rule, Table)
+        Next
+        Shown = WithAnswers(
+            Sub()
+                Handler(Main, "OpenMenu_Click", Main.OpenFileDialog)
+                Main.TabControl.SelectedIndex = 1
+            End Sub, DialogResult.No, B2x, Path.Combine(Folder, "doc.xml"))
         Assert.Equal({"現在設定中の内容を保存しますか？"}, Shown)
         Assert.Equal(Before, {Col(1, 2), Col(1, 3), Col(1, 5), Col(2, 4)})
     End Sub
