@@ -55,8 +55,11 @@ Friend Module TestHost
     ''' <summary>What frmMain_Load does after the mutex and licence checks; once per run.</summary>
     Public Sub StartMain()
         If Started Then
-            ' A test may have run F_MYBasePathSet (the licence check's): the program's folder again.
+            ' A test may have run F_MYBasePathSet (the licence check's): the program's folder again,
+            ' and the temp folder emptied as at a start.
             g_MYBasePath = AppDomain.CurrentDomain.BaseDirectory.TrimEnd("/"c, "\"c) & "\"
+            F_DeleteDirectory(g_B2xmlUTLTempFolder)
+            F_MakeFolder(g_B2xmlUTLTempFolder)
             Main.F_SetMainDefault(0)
             Return
         End If

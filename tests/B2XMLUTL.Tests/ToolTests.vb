@@ -26,13 +26,8 @@ Public Class ToolTests
         OnUi(AddressOf StartMain)
     End Sub
 
-    ''' <summary>The old PATH, and the temp folder left empty as the program's start leaves it.</summary>
     Public Sub Dispose() Implements IDisposable.Dispose
         Environment.SetEnvironmentVariable("PATH", OldPath)
-        OnUi(Sub()
-                 F_DeleteDirectory(g_B2xmlUTLTempFolder)
-                 F_MakeFolder(g_B2xmlUTLTempFolder)
-             End Sub)
     End Sub
 
     ''' <summary>What the editor and the file opener were given ("Notepad file", "xdg-open file"), once Count have come.</summary>
