@@ -243,10 +243,12 @@ Module mdlOptionCommon
     End Function
     Public Function F_OpenFile2(ByVal FileName As String) As Boolean
         Try
+            If Path.DirectorySeparatorChar = "\"c Then
+                Process.Start(FileName)
+                Return True
+            End If
             'Mono の ShellExecute は文書を xdg-open に渡す前に失敗を返すので、xdg-open を直接起動し、その結果を返す
-            Dim Info As New ProcessStartInfo("xdg-open", """" & F_NativePath(FileName) & """")
-            Info.UseShellExecute = False
-            Using Proc As Process = Process.Start(Info)
+            Using Proc As Process = Process.Start("xdg-open", """" & F_NativePath(FileName) & """")
                 Proc.WaitForExit()
                 Return Proc.ExitCode = 0
             End Using

@@ -23,28 +23,14 @@ Public Class EditTests
     Private Shared Function Load() As String
         Dim Folder As String = NewFolder()
         Dim XmlFile As String = WriteText(Folder, "doc.xml", Xml)
-        OnUi(Sub()
-                 StartMain()
-                 ' On screen the tab control has its window; Mono raises SelectedIndexChanged only then.
-                 Main.TabControl.Handle.ToString()
-             End Sub)
-        Assert.Empty(WithAnswers(Sub() Handler(Main, "NewMenu_Click", Main.OpenFileDialog), XmlFile))
+        OnUi(AddressOf StartMain)
+        Assert.Empty(WithAnswers(Sub() Handler(Main, "NewMenu_Click"), XmlFile))
         Return Folder
     End Function
 
-    ''' <summary>Runs a private handler of Target; a file dialog it uses is unmarked when hidden, so TestHost answers it again.</summary>
-    Private Shared Sub Handler(ByVal Target As Object, ByVal Name As String, Optional ByVal Dialog As CommonDialog = Nothing, Optional ByVal E As EventArgs = Nothing)
-        If Dialog IsNot Nothing Then
-            Dim F As Form = CType(GetType(CommonDialog).GetField("form", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(Dialog), Form)
-            F.Tag = Nothing
-            RemoveHandler F.VisibleChanged, AddressOf Unanswer
-            AddHandler F.VisibleChanged, AddressOf Unanswer
-        End If
+    ''' <summary>Runs a private handler of Target.</summary>
+    Private Shared Sub Handler(ByVal Target As Object, ByVal Name As String, Optional ByVal E As EventArgs = Nothing)
         Target.GetType().GetMethod(Name, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(Target, {Target, If(E, EventArgs.Empty)})
-    End Sub
-
-    Private Shared Sub Unanswer(ByVal sender As Object, ByVal e As EventArgs)
-        If Not CType(sender, Form).Visible Then CType(sender, Form).Tag = Nothing
     End Sub
 
     Private Shared Sub DoubleClick(ByVal Grid As String, ByVal Col As Integer, ByVal Row As Integer)
@@ -304,7 +290,7 @@ Public Class EditTests
                     F_LoadMCLFile()
                     Main.TabControl.SelectedIndex = 1
                     For Each Chosen As String In {StyFile, DocFile}
-                        Handler(g_frmRep, "AbstButton_Click", g_frmRep.OpenFileDialog)
+                        Handler(g_frmRep, "AbstButton_Click")
                         For I As Integer = 0 To 3
                             g_frmRep.LeftComboBox.SelectedIndex = I
                             Lists.Add(String.Join(",", g_frmRep.LeftListBox.Items.Cast(Of String)))
@@ -395,7 +381,7 @@ Public Class EditTests
                 g_frmRep.SetUpButton.PerformClick()
             End Sub))
         Dim Before As String()() = {Col(1, 2), Col(1, 3), Col(1, 5), Col(2, 4)}
-        Dim Shown As List(Of String) = WithAnswers(Sub() Handler(Main, "SaveMenu_Click", Main.SaveFileDialog), DialogResult.Yes, B2x)
+        Dim Shown As List(Of String) = WithAnswers(Sub() Handler(Main, "SaveMenu_Click"), DialogResult.Yes, B2x)
         Assert.StartsWith("テーブルを保存しました。", Shown.Last())
         Dim Table As String() = File.ReadAllLines(B2x)
         For Each Rule As String In {"<""sec""><M sec> : { pushContext sec }", "<""sec""><M sec id=""2""> : <""S"">$ATTRVAL[sec/id]",
@@ -405,7 +391,7 @@ Public Class EditTests
         Next
         Shown = WithAnswers(
             Sub()
-                Handler(Main, "OpenMenu_Click", Main.OpenFileDialog)
+                Handler(Main, "OpenMenu_Click")
                 Main.TabControl.SelectedIndex = 1
             End Sub, DialogResult.No, B2x, Path.Combine(Folder, "doc.xml"))
         Assert.Equal({"現在設定中の内容を保存しますか？"}, Shown)

@@ -28,20 +28,8 @@ Public Class TableJobTests
     ''' <summary>Calls a frmMain handler as its menu does, answering its dialogs; returns the messages.</summary>
     Private Shared Function Run(ByVal Name As String, ParamArray Answers() As Object) As List(Of String)
         Dim M As MethodInfo = GetType(frmMain).GetMethod(Name, BindingFlags.NonPublic Or BindingFlags.Instance)
-        OnUi(Sub()
-                 ' Mono's file dialog shows its one form each time: unmark it when hidden, so TestHost answers it again.
-                 For Each D As FileDialog In New FileDialog() {Main.OpenFileDialog, Main.SaveFileDialog}
-                     Dim F As Form = CType(GetType(FileDialog).GetField("form", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(D), Form)
-                     RemoveHandler F.VisibleChanged, AddressOf Unanswer
-                     AddHandler F.VisibleChanged, AddressOf Unanswer
-                 Next
-             End Sub)
         Return WithAnswers(Sub() M.Invoke(Main, New Object() {Nothing, EventArgs.Empty}), Answers)
     End Function
-
-    Private Shared Sub Unanswer(ByVal sender As Object, ByVal e As EventArgs)
-        If Not CType(sender, Form).Visible Then CType(sender, Form).Tag = Nothing
-    End Sub
 
     ''' <summary>Each row of grid 0 (基本), 1 (段) or 2 (字) as its visible cells joined by "|".</summary>
     Private Shared Function Rows(ByVal Tab As Integer) As String()
@@ -56,11 +44,7 @@ Public Class TableJobTests
 
     ''' <summary>A fresh start, a folder with the XML (and its DTD) and the table.</summary>
     Private Shared Function Prepare(Optional ByVal Enc As String = "utf-8") As String
-        ' On screen the tab control has its window; Mono raises SelectedIndexChanged only then.
-        OnUi(Sub()
-                 StartMain()
-                 Main.TabControl.Handle.ToString()
-             End Sub)
+        OnUi(AddressOf StartMain)
         Dim Folder As String = NewFolder()
         WriteText(Folder, "doc.xml", String.Format(Doc, Enc), Encoding.GetEncoding(Enc))
         WriteText(Folder, "doc.dtd", "<!ELEMENT doc ANY>")

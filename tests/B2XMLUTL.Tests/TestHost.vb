@@ -12,7 +12,6 @@ Imports System.Threading
 Friend Module TestHost
     Private ReadOnly Work As New BlockingCollection(Of Action)
     Private UiThread As Thread
-    Private Started As Boolean
 
     Public ReadOnly Messages As New List(Of String)
     Private ReadOnly Answers As New Queue(Of Object)
@@ -52,17 +51,8 @@ Friend Module TestHost
         End Get
     End Property
 
-    ''' <summary>What frmMain_Load does after the mutex and licence checks; once per run.</summary>
+    ''' <summary>What frmMain_Load does after the mutex and licence checks, as at each start.</summary>
     Public Sub StartMain()
-        If Started Then
-            ' A test may have run F_MYBasePathSet (the licence check's): the program's folder again,
-            ' and the temp folder emptied as at a start.
-            g_MYBasePath = AppDomain.CurrentDomain.BaseDirectory.TrimEnd("/"c, "\"c) & "\"
-            F_DeleteDirectory(g_B2xmlUTLTempFolder)
-            F_MakeFolder(g_B2xmlUTLTempFolder)
-            Main.F_SetMainDefault(0)
-            Return
-        End If
         F_MYBasePathSet()
         ' The test host's start path is not the program's: point it at the program's folder.
         g_MYBasePath = AppDomain.CurrentDomain.BaseDirectory.TrimEnd("/"c, "\"c) & "\"
@@ -74,7 +64,8 @@ Friend Module TestHost
         F_LoadMCLFile()
         F_MakeDataSetTable()
         Main.F_SetMainDefault(0)
-        Started = True
+        ' On screen the tab control has its window; Mono raises SelectedIndexChanged only then.
+        Main.TabControl.Handle.ToString()
     End Sub
 
     ''' <summary>A fresh folder for one test's files.</summary>
@@ -123,6 +114,9 @@ Friend Module TestHost
                 F.DialogResult = CType(Answer, DialogResult)
             ElseIf F.GetType().Name = "DialogForm" AndAlso TypeOf FieldOf(F, "owner") Is FileDialog Then
                 F.Tag = "answered"
+                ' Mono shows a file dialog's one form each time: answer it again once it has hidden.
+                RemoveHandler F.VisibleChanged, AddressOf Unanswer
+                AddHandler F.VisibleChanged, AddressOf Unanswer
                 Dim Dialog As FileDialog = CType(FieldOf(F, "owner"), FileDialog)
                 If TypeOf Answer Is String Then
                     Answers.Dequeue()
@@ -134,6 +128,10 @@ Friend Module TestHost
                 End If
             End If
         Next
+    End Sub
+
+    Private Sub Unanswer(ByVal sender As Object, ByVal e As EventArgs)
+        If Not CType(sender, Form).Visible Then CType(sender, Form).Tag = Nothing
     End Sub
 
     Private Function FieldOf(ByVal Target As Object, ByVal Name As String, Optional ByVal Owner As Type = Nothing) As Object

@@ -57,7 +57,6 @@ Public Class ToolTests
                             If F Is Nothing Then Return
                             Tick.Stop()
                             Shown = True
-                            Unmark(F)
                             Try
                                 Act(F)
                             Catch ex As Exception
@@ -73,14 +72,6 @@ Public Class ToolTests
         Assert.True(Shown, GetType(T).Name & " was not shown")
         Return Messages
     End Function
-
-    ''' <summary>Mono's file dialog shows its one form each time: unmark the window's dialogs when hidden, so TestHost answers them again.</summary>
-    Private Shared Sub Unmark(ByVal Owner As Form)
-        For Each D As FileDialog In Owner.GetType().GetFields(BindingFlags.NonPublic Or BindingFlags.Instance).Select(Function(X) TryCast(X.GetValue(Owner), FileDialog)).Where(Function(X) X IsNot Nothing)
-            AddHandler CType(GetType(FileDialog).GetField("form", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(D), Form).VisibleChanged,
-                Sub(Sender, E) If Not CType(Sender, Form).Visible Then CType(Sender, Form).Tag = Nothing
-        Next
-    End Sub
 
     Private Shared Sub Menu(ByVal Handler As String)
         GetType(frmMain).GetMethod(Handler, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(Main, {Nothing, EventArgs.Empty})
@@ -170,10 +161,7 @@ Public Class ToolTests
         Assert.Equal(Pmb & P2s, File.ReadAllText(B2x))
         ' File > 開く reads the joined table: p's end tag may be left out, b is inline.
         Dim Xml As String = WriteText(Folder, "doc.xml", Doc)
-        Assert.Empty(WithAnswers(Sub()
-                                     Unmark(Main)
-                                     Menu("OpenMenu_Click")
-                                 End Sub, B2x, Xml))
+        Assert.Empty(WithAnswers(Sub() Menu("OpenMenu_Click"), B2x, Xml))
         OnUi(Sub() Assert.Equal({"doc|段|必須", "p|段|省略可", "b|字|必須"},
                                 Main.BaseDGV.Rows.Cast(Of DataGridViewRow).Select(Function(R) String.Join("|", R.Cells.Cast(Of DataGridViewCell).Where(Function(C) C.OwningColumn.Visible).Select(Function(C) C.Value)))))
     End Sub
