@@ -12,6 +12,10 @@ Imports System.Threading
 Friend Module TestHost
     Private ReadOnly Work As New BlockingCollection(Of Action)
     Private UiThread As Thread
+    ''' <summary>A window of the UI thread, to reach it while it waits in a dialog.</summary>
+    Private Pump As Control
+    ''' <summary>Set once the UI thread did not come back: later tests fail at once instead of waiting.</summary>
+    Private Stuck As String
 
     Public ReadOnly Messages As New List(Of String)
     Private ReadOnly Answers As New Queue(Of Object)
@@ -20,6 +24,8 @@ Friend Module TestHost
         SyncLock Work
             If UiThread Is Nothing Then
                 UiThread = New Thread(Sub()
+                                          Pump = New Control()
+                                          Pump.Handle.ToString()
                                           For Each A As Action In Work.GetConsumingEnumerable()
                                               A()
                                           Next
@@ -29,6 +35,7 @@ Friend Module TestHost
                 UiThread.Start()
             End If
         End SyncLock
+        If Stuck IsNot Nothing Then Throw New TimeoutException(Stuck)
         Dim Failure As Exception = Nothing
         Dim Done As New ManualResetEventSlim()
         Work.Add(Sub()
@@ -40,7 +47,20 @@ Friend Module TestHost
                          Done.Set()
                      End Try
                  End Sub)
-        Done.Wait()
+        If Not Done.Wait(TimeSpan.FromMinutes(2)) Then
+            ' A dialog nobody answers (or a wait outside any dialog): fail, naming the open windows,
+            ' and cancel the dialogs so that the next tests can run.
+            Stuck = "The UI thread did not come back within 2 minutes. Open windows: " &
+                String.Join(", ", Application.OpenForms.Cast(Of Form)().Select(Function(F) F.GetType().Name & "「" & F.Text & "」" & If(F.Visible, "", " (hidden)")))
+            Pump.BeginInvoke(Sub()
+                                 For Each F As Form In Application.OpenForms.Cast(Of Form)().Where(Function(X) X.Visible AndAlso X.Modal).ToList()
+                                     F.DialogResult = DialogResult.Cancel
+                                 Next
+                             End Sub)
+            Dim Message As String = Stuck
+            If Done.Wait(TimeSpan.FromSeconds(30)) Then Stuck = Nothing
+            Throw New TimeoutException(Message)
+        End If
         If Failure IsNot Nothing Then Throw New Exception(Failure.Message, Failure)
     End Sub
 
