@@ -62,6 +62,16 @@ Public Class EditTests
         Tick.Start()
     End Sub
 
+    ''' <summary>Once frmAttri shows (inside WithAnswers): adds its items to Items, ticks the first and presses 設定.</summary>
+    Private Shared Sub TickFirstAttribute(ByVal Items As List(Of String))
+        WhenShown(Of frmAttri)(
+            Sub(F)
+                Items.AddRange(F.Attri_CheckList.Items.Cast(Of String))
+                F.Attri_CheckList.SetItemChecked(0, True)
+                F.SetButton.PerformClick()
+            End Sub)
+    End Sub
+
     ''' <summary>Column Col of grid 0 (基本), 1 (段) or 2 (字), full-width indents trimmed.</summary>
     Private Shared Function Col(ByVal Tab As Integer, ByVal C As Integer) As String()
         Dim Result As String() = Nothing
@@ -115,7 +125,7 @@ Public Class EditTests
     <Fact>
     Public Sub DanGridDoubleClicksFoldShowTextTickAttributesAndMarkHierarchy()
         Load()
-        Dim Items As String() = Nothing
+        Dim Items As New List(Of String)
         Assert.Empty(WithAnswers(
             Sub()
                 Main.TabControl.SelectedIndex = 1
@@ -128,12 +138,7 @@ Public Class EditTests
                 DoubleClick("Dan", 0, 1)
                 DoubleClick("Dan", 1, 2)
                 DoubleClick("Dan", 1, 4)
-                WhenShown(Of frmAttri)(
-                    Sub(F)
-                        Items = F.Attri_CheckList.Items.Cast(Of String).ToArray()
-                        F.Attri_CheckList.SetItemChecked(0, True)
-                        F.SetButton.PerformClick()
-                    End Sub)
+                TickFirstAttribute(Items)
                 DoubleClick("Dan", 2, 1)
                 Main.DanDGV.CurrentCell = Main.DanDGV(3, 4)
                 DoubleClick("Dan", 3, 4)
@@ -151,17 +156,12 @@ Public Class EditTests
     <Fact>
     Public Sub JiGridDoubleClicksShowTextAndTickAttributes()
         Load()
-        Dim Items As String() = Nothing
+        Dim Items As New List(Of String)
         Dim Shown As List(Of String) = WithAnswers(
             Sub()
                 Main.TabControl.SelectedIndex = 2
                 DoubleClick("Ji", 1, 0)
-                WhenShown(Of frmAttri)(
-                    Sub(F)
-                        Items = F.Attri_CheckList.Items.Cast(Of String).ToArray()
-                        F.Attri_CheckList.SetItemChecked(0, True)
-                        F.SetButton.PerformClick()
-                    End Sub)
+                TickFirstAttribute(Items)
                 DoubleClick("Ji", 2, 0)
             End Sub)
         Assert.Equal({"big"}, Shown)
@@ -363,11 +363,7 @@ Public Class EditTests
         Assert.Empty(WithAnswers(
             Sub()
                 Main.TabControl.SelectedIndex = 1
-                WhenShown(Of frmAttri)(
-                    Sub(F)
-                        F.Attri_CheckList.SetItemChecked(0, True)
-                        F.SetButton.PerformClick()
-                    End Sub)
+                TickFirstAttribute(New List(Of String))
                 DoubleClick("Dan", 2, 9)
                 Press(1) : Press(8)
                 For Each Rule In {({"2", "<""H"">$1"}), ({"9", "<""S"">$ATTRVAL[sec/id]"}), ({"4", g_TAISYOGAI})}
