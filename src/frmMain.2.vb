@@ -127,7 +127,7 @@ Partial Public Class frmMain
         DataGridViewCellStyle2.WrapMode = System.Windows.Forms.DataGridViewTriState.[True]
         Me.BaseDGV.RowHeadersDefaultCellStyle = DataGridViewCellStyle2
         Me.BaseDGV.RowHeadersVisible = False
-        Me.BaseDGV.RowTemplate.Height = 16
+        Me.BaseDGV.RowTemplate.Height = 20
         Me.BaseDGV.RowTemplate.Resizable = System.Windows.Forms.DataGridViewTriState.[False]
         Me.BaseDGV.SelectionMode = System.Windows.Forms.DataGridViewSelectionMode.CellSelect
         Me.BaseDGV.ShowCellToolTips = False
@@ -171,7 +171,7 @@ Partial Public Class frmMain
         Me.DanDGV.RowHeadersVisible = False
         DataGridViewCellStyle6.Alignment = System.Windows.Forms.DataGridViewContentAlignment.MiddleLeft
         Me.DanDGV.RowsDefaultCellStyle = DataGridViewCellStyle6
-        Me.DanDGV.RowTemplate.Height = 16
+        Me.DanDGV.RowTemplate.Height = 20
         Me.DanDGV.SelectionMode = System.Windows.Forms.DataGridViewSelectionMode.CellSelect
         Me.DanDGV.ShowCellToolTips = False
         '
@@ -214,7 +214,7 @@ Partial Public Class frmMain
         Me.JiDGV.Name = "JiDGV"
         Me.JiDGV.ReadOnly = True
         Me.JiDGV.RowHeadersVisible = False
-        Me.JiDGV.RowTemplate.Height = 16
+        Me.JiDGV.RowTemplate.Height = 20
         Me.JiDGV.SelectionMode = System.Windows.Forms.DataGridViewSelectionMode.CellSelect
         Me.JiDGV.ShowCellToolTips = False
         '

@@ -477,7 +477,7 @@ Partial Public Class frmMain
                 Exit Sub
             End If
             'ノンタグファイルをデータリストに統合する
-            g_NonTagFLG = F_AddUnusedTable(g_NonTagTableFile, g_B2xTableData)
+            g_NonTagFLG = F_AddUnusedTable(g_NonTagTableFile, g_B2xTableData) Or g_NonTagFLG
             'プログレスバー
             g_frmProgress.F_ViewProgBar("")
             If g_gblnCancelFlag = True Then
@@ -592,7 +592,8 @@ Partial Public Class frmMain
 
         ' Reached only when the Try block runs to its end or throws. Every Exit Sub inside it
         ' leaves after Finally, so a failed or cancelled load never shows this prompt. When the
-        ' block completes, g_NonTagFLG holds the value returned by F_AddUnusedTable.
+        ' block completes, g_NonTagFLG tells whether F_LoadB2XKihon or F_AddUnusedTable found
+        ' lines that match nothing.
         If g_NonTagFLG = True Then
             Result = MessageBox.Show("XMLファイルに存在しないタグは、画面に表示できないため編集できません。" & vbCrLf & _
                                      "ただし、保存時にテーブルの最後に付加することができます。" & vbCrLf & _

@@ -9,9 +9,12 @@ Partial Public Class frmMain
                 ' grid only while its own flag is 1, so a tab the user never visits keeps its flag
                 ' until it is shown.
                 If (g_KihonDbClickFLG1 = 1 Or g_KihonDbClickFLG2 = 1) Then
+                    ' A tab event handled inside this run's DoEvents runs this code again and
+                    ' replaces g_frmProgress, so this run closes the window it opened itself.
+                    Dim Progress As New frmProgress
                     Try
                         Me.Enabled = False
-                        g_frmProgress = New frmProgress
+                        g_frmProgress = Progress
                         g_frmProgress.StartPosition = FormStartPosition.CenterScreen
 
                         Me.AddOwnedForm(g_frmProgress)
@@ -91,8 +94,8 @@ Partial Public Class frmMain
                     Finally
                         ' This runs after success, failure, cancel or an exception alike, so every
                         ' path ends with a full bar, an enabled form and a closed progress window.
-                        g_frmProgress.ProgBar.Value = g_frmProgress.ProgBar.Maximum
-                        g_frmProgress.Refresh()
+                        Progress.ProgBar.Value = Progress.ProgBar.Maximum
+                        Progress.Refresh()
                         System.Windows.Forms.Application.DoEvents()
 
                         Me.Enabled = True
@@ -113,8 +116,8 @@ Partial Public Class frmMain
                             g_gblnCancelFlag = False
                         End If
 
-                        Me.RemoveOwnedForm(g_frmProgress)
-                        g_frmProgress.Close()
+                        Me.RemoveOwnedForm(Progress)
+                        Progress.Close()
                         DanDGV.Refresh()
                         JiDGV.Refresh()
                         Me.TopMost = True

@@ -205,14 +205,14 @@ Module mdlLoadSave
                             KaisoFlg = 5
                         End If
                         ' A paragraph rule has the form "[/ctx/] search : [{push/pop list}]
-                        ' replacement". Only the text before the first ':' and the text between
-                        ' the first and second ':' are parsed; F8_ORGData keeps the whole line.
+                        ' replacement". The line is split at its first ':' only, so the
+                        ' replacement may hold ':' too; F8_ORGData keeps the whole line.
                         ' Lines without ':' are skipped here, and their slot keeps empty fields.
                         If KaisoFlg = 2 And CBool(InStr(1, LineText, ":") > 0) Then
 
                             DanRNow = DanRNow + 1
 
-                            BlockKugiri = Strings.Split(LineText, ":")
+                            BlockKugiri = Strings.Split(LineText, ":", 2)
                             If Left(BlockKugiri(0), 1) = "/" Then
                                 ' A line that starts with "/" carries a context name between the
                                 ' first two "/". Example: "/ sec / <"p"><M p> : x" gives KaisoNow
@@ -274,7 +274,7 @@ Module mdlLoadSave
 
                             ' An inline rule is "search : replacement", where the search is one or
                             ' more "<M name attrs>" tags written back to back.
-                            Kugiri = Strings.Split(LineText, ":")
+                            Kugiri = Strings.Split(LineText, ":", 2)
                             BlockCount = 1
                             BlockKugiri = Strings.Split(Kugiri(0), "<M ")
                             ' The count is the number of "<M " in the search text. "<M em
@@ -2748,8 +2748,8 @@ Module mdlLoadSave
                     Qx = Replace(Qx, vbTab, "")
                     Qx = Trim(Qx)
                     ' Entries in g_UnusedJiList come from rule lines that contained ':', so piece
-                    ' 1 exists. Only the text up to a second ':' is kept as the replacement.
-                    KUGIRIBlock = Strings.Split(Qx, ":")
+                    ' 1 exists. Everything after the first ':' is the replacement.
+                    KUGIRIBlock = Strings.Split(Qx, ":", 2)
 
                     HozonX = HozonX + 1
                     ReDim Preserve HozonJI(HozonX)

@@ -12,6 +12,8 @@ Module mdlXML
         Dim xmlDoc As New System.Xml.XmlDocument
 
         Try
+            ' The DTD beside the file (F_CopyDTDFile) is read, so its entities are declared.
+            xmlDoc.XmlResolver = New XmlUrlResolver()
             'Load()の引数にはファイル名を渡します
             xmlDoc.Load(XMLName)
 
@@ -40,6 +42,8 @@ Module mdlXML
         Dim xmlDoc As New System.Xml.XmlDocument
 
         Try
+            ' The DTD beside the file (F_CopyDTDFile) is read, so its entities are declared.
+            xmlDoc.XmlResolver = New XmlUrlResolver()
             'Load()の引数にはファイル名を渡します
             xmlDoc.Load(XMLName)
 

@@ -15,7 +15,7 @@ Public Class TableJobTests
     End Sub
 
     Private Const Doc As String = "<?xml version=""1.0"" encoding=""{0}""?>" & vbLf & "<!DOCTYPE doc SYSTEM ""doc.dtd"">" & vbLf &
-        "<doc><title>見出し</title><sec><title>節</title><p id=""a"">本文の<em>強調</em>です。</p>" & vbLf & "<p>二つ目<em>語</em></p></sec><p>結び</p></doc>"
+        "<doc><title>見出し</title><sec><title>節</title><p id=""a"">本文の<em>強調</em>です。</p>" & vbLf & "<p>二つ目<em>語</em></p></sec><p>結び&co;</p></doc>"
 
     Private Shared ReadOnly Table As String = String.Join(vbCrLf, {"# table", "doc\tp\ty", "title\tp\ty", "sec\tp\ty", "p\tp\ty", "em\tc\ty", "note\tp\ty", "",
         "<Para-rule>", "<""doc""><M doc> : <C doc>", "<""doc_end""><M doc_end> : <C /doc>",
@@ -47,7 +47,7 @@ Public Class TableJobTests
         OnUi(AddressOf StartMain)
         Dim Folder As String = NewFolder()
         WriteText(Folder, "doc.xml", String.Format(Doc, Enc), Encoding.GetEncoding(Enc))
-        WriteText(Folder, "doc.dtd", "<!ELEMENT doc ANY>")
+        WriteText(Folder, "doc.dtd", "<!ELEMENT doc ANY><!ENTITY co ""（完）"">")
         WriteText(Folder, "t.b2x", Table)
         Return Folder
     End Function
@@ -87,6 +87,8 @@ Public Class TableJobTests
         Dim Temp As String = g_B2xmlUTLTempFolder.Replace("\", "/")
         Assert.Equal(Enc <> "utf-8", File.Exists(Temp & "ANSIXML.xml"))
         Assert.Equal(Enc <> "utf-8", File.Exists(Temp & "doc.dtd"))
+        ' The DTD is read: its entity's text is in the element's content.
+        Assert.Contains("結び（完）／■□■／", g_XMLData.Select(Function(D) D.F18_NaiyoSyosai))
     End Sub
 
     Private Shared ReadOnly Merged() As String = {"×|－|<C doc>", "×|－|<""見出し"">$1", "×|－|<C />", "×(▼sec)|－|<C sec>", "sec|●|<""節見出し"">$1", "↑|○|↑",
@@ -127,6 +129,16 @@ Public Class TableJobTests
         Run("OpenMenu_Click", Saved, Xml, DialogResult.No)
         Assert.Equal(Before, Rows(1).Concat(Rows(2)).ToArray())
         Assert.True(g_NonTagFLG)
+        ' Only a basic line matches nothing: it is offered and kept; replacements keep their ':'.
+        Dim Lone As String = WriteText(Folder, "lone.b2x", Table.Replace("<""note""><M note>$1 : <""注"">$1", "").Replace("<M strong>$1 : <S 太字>$1", "").
+                                       Replace("<S 強調>$1", "<B:x>$1</B>").Replace("<""本文"">$1", "<""本文"">http://x/$1"))
+        Assert.EndsWith("編集できないタグを表示しますか？", Run("OpenMenu_Click", DialogResult.No, Lone, Xml, DialogResult.No).Last())
+        Assert.Equal({"×|－|<""本文"">http://x/$1", "em|有|－|－|<B:x>$1</B>"}, {Rows(1)(11).Substring(6), Rows(2)(0)})
+        Assert.EndsWith("編集不可能なタグも保存しますか？", Run("SaveMenu_Click", DialogResult.Yes, DialogResult.OK)(0))
+        Dim Kept() As String = File.ReadAllLines(Lone)
+        For Each Line As String In {"note" & vbTab & "p" & vbTab & "y", "<M em>$1 : <B:x>$1</B>", "<""p""><M p>$1 : <""本文"">http://x/$1"}
+            Assert.Contains(Line, Kept)
+        Next
     End Sub
 
     <Fact>
@@ -164,7 +176,10 @@ Public Class TableJobTests
                  GetType(frmMain).GetMethod("BaseDGV_CellDoubleClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(Main, {Main.BaseDGV, New DataGridViewCellEventArgs(2, 3)})
                  Assert.Equal("省略可", Main.BaseDGV(2, 3).Value)
                  Assert.Equal(14, Main.DanDGV.Rows.Count)
+                 ' A mouse click raises Click while the rebuild of SelectedIndexChanged waits in DoEvents.
+                 Main.TabControl.BeginInvoke(New Action(Sub() GetType(Control).GetMethod("OnClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(Main.TabControl, {EventArgs.Empty})))
                  Main.TabControl.SelectedIndex = 1
+                 Assert.Empty(Main.OwnedForms.OfType(Of frmProgress))
                  Assert.True(g_ReplaceFormFlG AndAlso g_frmRep.Visible)
              End Sub)
         Assert.Equal(Tree.Where(Function(R) Not R.StartsWith("/p")).ToArray(), Rows(1).Select(Function(R) R.Substring(0, R.Length - 5)).ToArray())
