@@ -364,6 +364,7 @@ Module mdlOptionCommon
     '     変換テーブル(.b2x)はテーブル１(.pmb)・テーブル２(.p2s)に分けて渡す
     '     変換プログラムのメッセージは LogFile に書く
     '     HaniSitei（範囲指定）は "" のみ（文書全体）
+    '     CodeNo は出力の文字コード番号。逆変換の XML 文書では 2 は Shift_JIS（b2x の対象エンコード）
     '********************************************************************************
     Public Function F_B2xmlExecuteActivePerl(ByVal PerlPath As String, ByVal WorkPath As String, ByVal B2xmlPath As String, _
                                              ByVal HenkanNo As Integer, ByVal InFile As String, ByVal TableFile As String, _
@@ -380,7 +381,7 @@ Module mdlOptionCommon
 
             Dim Args As String = ""
             For Each Arg As String In New String() {B2xmlPath & "MCB2-conv.pl", HenkanNo.ToString(), InFile, OutFile, PmbFile, P2sFile, _
-                                                    F_GetEncoding(InFile).WebName, F_CodeEncoding(CodeNo).WebName, FilterFile}
+                                                    F_GetEncoding(InFile).WebName, IIf(HenkanNo = 2 AndAlso CodeNo = 2, "shift_jis", F_CodeEncoding(CodeNo).WebName), FilterFile}
                 If Arg <> "" Then Args &= " """ & F_NativePath(Arg) & """"
             Next
             Dim Info As New ProcessStartInfo(PerlPath, Args)

@@ -98,6 +98,7 @@ Public Class ToolTests
         Dim Back As String = WriteText(Folder, "back.pl", "while (<STDIN>) { s/Tokyo/大阪/g; print }" & vbLf)
         Dim Txt As String = Path.Combine(Folder, "doc.txt")
         Dim Xml2 As String = WriteText(Folder, "doc2.xml", "old")
+        Dim Sjis As String = Path.Combine(Folder, "sjis.xml")
         Dim Messages As List(Of String) = Tool(Of frmChange)("ChangeMenu_Click",
             Sub(F)
                 Fill(F, 0, True)
@@ -105,19 +106,24 @@ Public Class ToolTests
                 Fill(F, 1, True)
                 F.RSaveComboBox.SelectedIndex = 1
                 F.ChangeDoButton.PerformClick()
+                F.RSaveComboBox.SelectedIndex = 0
+                F.SaveFileText2.Text = Sjis
+                F.ChangeDoButton.PerformClick()
                 F.CloseButton.PerformClick()
-            End Sub, Xml, B2x, Rep, Txt, DialogResult.Yes, Txt, B2x, Back, Xml2, DialogResult.Yes, DialogResult.No)
+            End Sub, Xml, B2x, Rep, Txt, DialogResult.Yes, Txt, B2x, Back, Xml2, DialogResult.Yes, DialogResult.No, DialogResult.No)
 
         Assert.Equal({"変換処理が終了しました。" & vbCrLf & "変換結果を表示しますか？",
                       "保存ファイル名が既に存在します。" & vbCrLf & "このまま処理を続けますか？",
+                      "逆変換処理が終了しました。" & vbCrLf & "変換結果を表示しますか？",
                       "逆変換処理が終了しました。" & vbCrLf & "変換結果を表示しますか？"}, Messages)
         Assert.Equal({"xdg-open " & Txt}, Opened(1))
         ' The string table became a Perl filter, applied to the output and kept beside the table as rep.pl.
         Assert.Equal("<""本文"">Tokyo <S 太字>world" & vbCrLf, File.ReadAllText(Txt))
         Assert.True(File.Exists(Path.Combine(Folder, "rep.pl")))
-        ' The .pl filter was applied as it is to the input of the reverse conversion.
-        Assert.Equal("<?xml version=""1.0"" encoding=""utf-8""?>" & vbCrLf & "<doc>" & vbCrLf & "<p>大阪 <b>world</b></p>" & vbCrLf & "</doc>" & vbCrLf,
-                     File.ReadAllText(Xml2))
+        ' The .pl filter was applied as it is to the input of the reverse conversion, saved in UTF-8 and in Shift_JIS.
+        Dim Body As String = vbCrLf & "<doc>" & vbCrLf & "<p>大阪 <b>world</b></p>" & vbCrLf & "</doc>" & vbCrLf
+        Assert.Equal("<?xml version=""1.0"" encoding=""utf-8""?>" & Body, File.ReadAllText(Xml2))
+        Assert.Equal(Encoding.GetEncoding("shift_jis").GetBytes("<?xml version=""1.0"" encoding=""shift_jis""?>" & Body), File.ReadAllBytes(Sjis))
     End Sub
     <Fact>
     Public Sub ChangeWindowRefusesAnEmptyFieldAndOffersTheConverterLog()
