@@ -165,12 +165,20 @@ Public Class frmMakeFilter
     ''' 中止ボタンを押した時の処理
     ''' </summary>
     Private Sub CancelBtn_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CancelBtn.Click
-        ' Only this button saves My.Settings. Closing the window another way skips the save.
         My.Settings.Save()
         Me.Close()
     End Sub
 
     Private Sub frmMakeFilter_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
+        Try
+            '入力値の保存
+            My.Settings.Filter_FilterNameValue = FilterNameText.Text
+            My.Settings.Filter_RepTableValue = RepTableText.Text
+            My.Settings.Filter_ReverseCheckValue = ReverseCheck.Checked
+            My.Settings.Filter_MultiLineCheckValue = MultiLineCheck.Checked
+            My.Settings.Save()
+        Catch ex As Exception
+        End Try
         ' Runs on every close path, so the main form always gets focus back.
         My.Forms.frmMain.Focus()
     End Sub
