@@ -597,7 +597,7 @@ Partial Public Class frmMain
                                         strmessage = Split(NaiyoTmp, "／■■■／")
                                         ' Takes segments 0 to (level of this entry − level of the
                                         ' row), the text from this entry back up to the row, and
-                                        ' stops the walk. For example, row level 2 and entry level
+                                        ' moves on. For example, row level 2 and entry level
                                         ' 4 gives a limit of 2, so segments 0, 1 and 2 are
                                         ' appended. When there are too
                                         ' few segments, the markers are stripped and the whole
@@ -607,7 +607,7 @@ Partial Public Class frmMain
                                             For SInx = 0 To CInt(XZenkaisoText) - CInt(ZenkaisoText)
                                                 NeiyoSyousai = NeiyoSyousai & strmessage(SInx)
                                             Next
-                                            Exit For
+                                            Continue For
                                         End If
                                     End If
 
@@ -716,7 +716,7 @@ Partial Public Class frmMain
                                             For SInx = 0 To CInt(XZenkaisoText) - CInt(ZenkaisoText)
                                                 NeiyoSyousai = NeiyoSyousai & strmessage(SInx)
                                             Next
-                                            Exit For
+                                            Continue For
                                         End If
                                     End If
 

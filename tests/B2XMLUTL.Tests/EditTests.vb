@@ -9,6 +9,9 @@ Public Class EditTests
         "<sec id=""1""><title>One</title><p>Hello <em lang=""en"">big</em> world</p><p>Second</p></sec>" & vbLf &
         "<sec id=""2""><title>Two</title><p>Third</p></sec>" & vbLf & "</doc>" & vbLf
 
+    ' Several inline children. 段 rows: 0 doc, 1 p, 2 /p, 3 p, 4 /p, 5 /doc; 字 rows: 0 em, 1 /em, 2 b, 3 /b, 4 em, 5 i, 6 /i, 7 u, 8 /u, 9 /em.
+    Private Const Several As String = "<doc><p>付録の段落。<em>注意</em>と<b kind=""x"">太字</b>です。</p><p>x<em>強<i>い</i>と<u>弱</u>い</em>。</p></doc>"
+
     Private Const Sty As String = "PARA 見出し {" & vbLf & "NEXT 本文" & vbLf & "}" & vbLf & "STYLE 太字 {" & vbLf & "}" & vbLf & "MACRO ruby(a,b) {" & vbLf & "}" & vbLf
 
     ''' <summary>Leaves no replace window and the hierarchy button as a new start finds it.</summary>
@@ -20,9 +23,9 @@ Public Class EditTests
     End Sub
 
     ''' <summary>Loads the test XML through File > New; returns its folder.</summary>
-    Private Shared Function Load() As String
+    Private Shared Function Load(Optional ByVal Text As String = Xml) As String
         Dim Folder As String = NewFolder()
-        Dim XmlFile As String = WriteText(Folder, "doc.xml", Xml)
+        Dim XmlFile As String = WriteText(Folder, "doc.xml", Text)
         OnUi(AddressOf StartMain)
         Assert.Empty(WithAnswers(Sub() Handler(Main, "NewMenu_Click"), XmlFile))
         Return Folder
@@ -151,6 +154,9 @@ Public Class EditTests
         Assert.Equal("id=""1""", g_XMLData(1).F7_Zokusei)
         Assert.Equal("○", Used()(4))
         OnUi(Sub() Assert.Equal("階層終了", Main.UsedButton.Text))
+        ' ... and after the second one.
+        Load(Several)
+        Assert.Equal({"付録の段落。注意と太字です。"}, WithAnswers(Sub() DoubleClick("Dan", 1, 1)))
     End Sub
 
     <Fact>
@@ -168,6 +174,8 @@ Public Class EditTests
         Assert.Equal({"lang=""en"""}, Items)
         Assert.Equal({"lang=""en""", "－"}, Col(2, 2))
         Assert.Equal("lang=""en""", g_XMLData(g_JINo(0)).F7_Zokusei)
+        Load(Several)
+        Assert.Equal({"強いと弱い"}, WithAnswers(Sub() DoubleClick("Ji", 1, 4)))
     End Sub
 
     <Fact>
