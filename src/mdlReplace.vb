@@ -230,16 +230,15 @@ Friend Module mdlReplace
                 Dim XmlDataNo As Integer = dR.Item("XMLNo")
                 Dim Zokusei_Naiyo As String = g_XMLData(XmlDataNo).F13_ZokuseiNaiyo
                 Dim NodeName As String = g_XMLData(XmlDataNo).F3_NodeName
-                Dim ReplaceText As String = g_XMLData(XmlDataNo).F9_ReplaceText
+                Block = g_XMLData(XmlDataNo).F8_Block
 
                 '段落加｢ + ｣の数
-                If InStr(1, ReplaceText, "－", CompareMethod.Binary) > 0 Or _
-                InStr(1, ReplaceText, "●", CompareMethod.Binary) > 0 Then
-                    ' Unlike the paragraph version, rule starts are counted from the replacement
-                    ' text rather than from the block column.
+                If InStr(1, Block, "－", CompareMethod.Binary) > 0 Or _
+                InStr(1, Block, "●", CompareMethod.Binary) > 0 Then
+                    ' Counts rows that start a rule, as the paragraph version does.
                     CNt = CNt + 1
                 End If
-                If R = RS_SelectUe AndAlso CNt > 1 Then
+                If R = RS_SelectShita AndAlso CNt > 1 Then
                     '段落加個数｢ + ｣の数エラー
                     RS_ErrorPl = True
                 End If

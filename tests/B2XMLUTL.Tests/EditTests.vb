@@ -362,6 +362,20 @@ Public Class EditTests
         Assert.All(Col(1, 4), Sub(B) Assert.Equal("－", B))
         Assert.Equal({"<S B>$1", "↑"}, Col(2, 4))
         Assert.Equal({"●", "○"}, Col(2, 3))
+        ' The block is released; two 字 rules are not released at once, as on the 段 grid.
+        Shown = WithAnswers(
+            Sub()
+                g_frmRep.ReleaseButton.PerformClick()
+                For Each Row As Integer In {0, 1}
+                    g_frmRep.ReplaceTextBox.Text = "<S " & Row & ">"
+                    Main.JiDGV.CurrentCell = Main.JiDGV(4, Row)
+                    g_frmRep.SetUpButton.PerformClick()
+                Next
+                Main.JiDGV(4, 0).Selected = True
+                g_frmRep.ReleaseButton.PerformClick()
+            End Sub)
+        Assert.Equal({"複数の設定を解除することはできません。"}, Shown)
+        Assert.Equal({"<S 0>", "<S 1>"}, Col(2, 4))
     End Sub
 
     <Fact>
