@@ -147,7 +147,7 @@ Public Class frmAttri
                     'セルカラーを白に変更。アンドゥ用塗りつぶし位置も白に
                     Call F_Anaume(DanJI)
                     'アンドゥ戻し点検情報変更
-                    Call F_RefreshColorBetween(RowIndex, RowIndex, 1, 0)
+                    Call F_RefreshColorBetween(DanJINo, DanJINo, 1, 0)
                     'セット！
                     Call frmMain.F_ViewGridDanJi(1, RowIndex, 2, 1, True, -1)
                 End If

@@ -372,7 +372,7 @@ Partial Public Class frmMain
                                 Next
                             End If
                         End If
-                        Call F_KaisoSameTag(newStartCnt, newEndCnt, replace1, replace2, 2)
+                        Call F_KaisoSameTag(newTBL.Rows(newStartCnt)("DanJiNo"), newTBL.Rows(newEndCnt)("DanJiNo"), replace1, replace2, 2)
                     End If
                 Else
                     Dim KK As Integer
@@ -390,7 +390,7 @@ Partial Public Class frmMain
 
                             g_XMLData(xNo4).F15_KaisoUsed = newKaisoN
                             If g_XMLData(xNo4).F8_Block = ChrW(9679) Then '●
-                                For J = KK + 1 To g_DanNo(UBound(g_DanNo))
+                                For J = Dr("DanJiNo") + 1 To g_DanNo(UBound(g_DanNo))
                                     tmpNo = g_DanNo(J)
                                     If g_XMLData(tmpNo).F8_Block <> ChrW(9675) Then Exit For '丸
                                     g_XMLData(tmpNo).F15_KaisoUsed = ChrW(215) & newKaisoName3 'さらに表示
@@ -401,7 +401,7 @@ Partial Public Class frmMain
 
                             g_XMLData(xNo4).F15_KaisoUsed = newKaisoN
                             If g_XMLData(xNo4).F8_Block = ChrW(9679) Then '●
-                                For J = KK + 1 To g_DanNo(UBound(g_DanNo))
+                                For J = Dr("DanJiNo") + 1 To g_DanNo(UBound(g_DanNo))
                                     tmpNo = g_DanNo(J)
                                     If g_XMLData(tmpNo).F8_Block <> ChrW(9675) Then Exit For '丸
                                     g_XMLData(tmpNo).F15_KaisoUsed = ChrW(215) 'さらに表示
@@ -409,7 +409,7 @@ Partial Public Class frmMain
                             End If
                         End If
                     Next
-                    Call F_KaisoSameTag(newStartCnt, newEndCnt, replace1, replace2, 2)
+                    Call F_KaisoSameTag(newTBL.Rows(newStartCnt)("DanJiNo"), newTBL.Rows(newEndCnt)("DanJiNo"), replace1, replace2, 2)
                 End If
                 'あなめなら実行
                 Call F_Anaume(1)

@@ -16,6 +16,9 @@ Partial Public Class frmMain
         Dim l_DanData() As String
         Dim l_KaisoData() As String
         Dim OTTO As Integer
+        Dim l_KaishiDanJiNo As Integer
+        Dim l_SyuryoDanJiNo As Integer
+        Dim l_DanJiNo As Integer
         Try
             ' Every row's F15_KaisoUsed and F17_KaisoName are copied here so that a failed
             ' F_KaisoSameTag check can put them all back.
@@ -40,6 +43,7 @@ Partial Public Class frmMain
             '階層利用の状態を保存
             With g_XMLBaseDataSet.Tables(g_DataTableName(1)).Rows(KAISHI)
                 l_XMLNo = CInt(.Item("XMLNo"))
+                l_KaishiDanJiNo = CInt(.Item("DanJiNo"))
                 l_MaruPath = F_MaruPath(l_XMLNo)
                 l_CurStaKaisoName = .Item("階層利用").ToString()
                 '階層○を削除する
@@ -49,11 +53,13 @@ Partial Public Class frmMain
             End With
             With g_XMLBaseDataSet.Tables(g_DataTableName(1)).Rows(SYURYO)
                 l_StatusKaisoTAG = .Item("階層利用").ToString()
+                l_SyuryoDanJiNo = CInt(.Item("DanJiNo"))
             End With
             '段を変化させる
             For OTTO = KAISHI To SYURYO
                 With g_XMLBaseDataSet.Tables(g_DataTableName(1)).Rows(OTTO)
                     l_XMLNo = CInt(.Item("XMLNo"))
+                    l_DanJiNo = CInt(.Item("DanJiNo"))
                 End With
                 l_XMLStatus = g_XMLData(l_XMLNo).F8_Block
                 'STATUS、階層の状態を取得
@@ -111,7 +117,7 @@ Partial Public Class frmMain
                     If l_XMLStatus = "●" Then
                         '段は●(Dan1)、●(Dan1、Dan2)、●(Dan1、Dan2、Dan3)などで入っている
                         '段だけ考えればよい
-                        For DanMax As Integer = OTTO + 1 To g_DanMax
+                        For DanMax As Integer = l_DanJiNo + 1 To g_DanMax
                             Dim DanXmlNo As Integer
                             Dim DankaisoData As String
                             Dim DankaisoName As String
@@ -132,7 +138,7 @@ Partial Public Class frmMain
             If g_ETCCheckFLG = False Then
                 ' On a failed match, the snapshot is restored, P is popped once, and the button
                 ' caption is reset before returning False.
-                If F_KaisoSameTag(KAISHI, SYURYO, l_CurStaKaisoName, l_StatusKaisoTAG, 1) = False Then
+                If F_KaisoSameTag(l_KaishiDanJiNo, l_SyuryoDanJiNo, l_CurStaKaisoName, l_StatusKaisoTAG, 1) = False Then
                     For i = 0 To UBound(g_XMLData)
                         g_XMLData(i).F15_KaisoUsed = l_DanData(i)
                         g_XMLData(i).F17_KaisoName = l_KaisoData(i)

@@ -9,6 +9,9 @@ Public Class EditTests
         "<sec id=""1""><title>One</title><p>Hello <em lang=""en"">big</em> world</p><p>Second</p></sec>" & vbLf &
         "<sec id=""2""><title>Two</title><p>Third</p></sec>" & vbLf & "</doc>" & vbLf
 
+    ' A subtree before two like secs. 段 rows: 0 doc, 1 front, 2 note, 3 /note, 4 /front, 5 sec, 6 h, 7 /h, 8 para, 9 /para, 10 /sec, 11 sec, … 17 /doc.
+    Private Const Front As String = "<doc><front><note>n</note></front><sec><h>A</h><para>a</para></sec><sec><h>B</h><para>b</para></sec></doc>"
+
     ' Several inline children. 段 rows: 0 doc, 1 p, 2 /p, 3 p, 4 /p, 5 /doc; 字 rows: 0 em, 1 /em, 2 b, 3 /b, 4 em, 5 i, 6 /i, 7 u, 8 /u, 9 /em.
     Private Const Several As String = "<doc><p>付録の段落。<em>注意</em>と<b kind=""x"">太字</b>です。</p><p>x<em>強<i>い</i>と<u>弱</u>い</em>。</p></doc>"
 
@@ -44,6 +47,21 @@ Public Class EditTests
     Private Shared Sub Press(ByVal Row As Integer, Optional ByVal Button As String = "UsedButton")
         Main.DanDGV.CurrentCell = Main.DanDGV(3, Row)
         Handler(Main, Button & "_Click")
+    End Sub
+
+    ''' <summary>Loads Front, makes h and /h a block, folds front and marks the first sec's h to /para (grid rows 3 to 6).</summary>
+    Private Shared Sub FoldAndMark()
+        Load(Front)
+        Assert.Empty(WithAnswers(
+            Sub()
+                Main.TabControl.SelectedIndex = 1
+                g_frmRep.ReplaceTextBox.Text = "<""H"">$1"
+                Main.DanDGV.CurrentCell = Main.DanDGV(5, 6)
+                Main.DanDGV(5, 7).Selected = True
+                g_frmRep.SetUpButton.PerformClick()
+                DoubleClick("Dan", 0, 1)
+                Press(3) : Press(6)
+            End Sub))
     End Sub
 
     ''' <summary>Types Text into Box, a character message each, as the keyboard does.</summary>
@@ -132,10 +150,20 @@ Public Class EditTests
         Assert.Empty(WithAnswers(
             Sub()
                 Main.TabControl.SelectedIndex = 1
+                g_frmRep.ReplaceTextBox.Text = "<""S"">"
+                Main.DanDGV.CurrentCell = Main.DanDGV(5, 1)
+                g_frmRep.SetUpButton.PerformClick()
                 DoubleClick("Dan", 0, 1)
             End Sub))
         Assert.Equal({"- doc", "+ sec", "- sec", "title", "/title", "p", "/p", "/sec", "/doc"}, Col(1, 0))
         Assert.Equal({"×", "－", "×", "×", "×", "×", "×", "×", "×"}, Used())
+        ' Folded, the second sec's own attribute makes its 置換 (a copy of the first's) a rule of its own.
+        Assert.Empty(WithAnswers(
+            Sub()
+                TickFirstAttribute(New List(Of String))
+                DoubleClick("Dan", 2, 2)
+            End Sub))
+        Assert.Equal("0", g_XMLData(g_DanNo(9)).F16_CellColor)
         Dim Shown As List(Of String) = WithAnswers(
             Sub()
                 DoubleClick("Dan", 0, 1)
@@ -199,6 +227,10 @@ Public Class EditTests
         Assert.Equal({"×(▼title)", "title(▲title)"}, Used().Skip(2).Take(2))
         Assert.Equal({"×(▼title)", "title(▲title)"}, Used().Skip(10).Take(2))
         Assert.Equal({"p", "title"}, Names())
+        ' With a subtree folded above, as unfolded: the likes follow, and the block's /h takes the start.
+        FoldAndMark()
+        Assert.Equal({"×(▼h)", "↑", "h", "h(▲h)", "×", "×", "×(▼h)", "↑", "h", "h(▲h)", "×", "×"}, Used().Skip(3))
+        Assert.Equal("×(▼h)", g_XMLData(g_DanNo(7)).F15_KaisoUsed)
     End Sub
 
     <Fact>
@@ -245,6 +277,19 @@ Public Class EditTests
         Assert.All(Used(), Sub(U) Assert.Equal("×", U))
         Assert.All(g_XMLData, Sub(D) Assert.Equal("", D.F17_KaisoName & ""))
         Assert.Empty(Names())
+        ' Folded above, as unfolded: a middle row, then the rows from the end down to the next block's start, with their likes.
+        FoldAndMark()
+        Assert.Empty(WithAnswers(
+            Sub()
+                Press(5, "UnUsedButton")
+                Main.DanDGV.CurrentCell = Main.DanDGV(3, 6)
+                For Each R As Integer In {7, 8, 9}
+                    Main.DanDGV(3, R).Selected = True
+                Next
+                Handler(Main, "UnUsedButton_Click")
+            End Sub))
+        Assert.Equal({"×(▼h)", "↑", "×", "×(▲h)", "×", "×", "×(▼h)", "↑", "×", "×(▲h)", "×", "×"}, Used().Skip(3))
+        Assert.Equal("×(▼h)", g_XMLData(g_DanNo(13)).F15_KaisoUsed)
     End Sub
 
     <Fact>
