@@ -126,7 +126,11 @@ Public Class frmCheck
                 RowEndFlg = False
                 '選択行を取得
                 frmMain.F_GetSelectDataGridRow(SelTab, ColcNo, SelRow)
-                SelectRow = SelRow
+                SelectRow = CInt(g_XMLBaseDataSet.Tables(g_DataTableName(SelTab)).Rows(SelRow).Item("DanJiNo"))
+            End If
+            '段を再表示(全行を開く)
+            If SelTab = 1 Then
+                Call frmMain.F_ViewGridDanJi(1, 0, 0, 0, False, -1)
             End If
 
             Do

@@ -200,13 +200,25 @@ Public Class TableJobTests
         Dim Report As String = Opened(Copy)
         Assert.Contains("9　行目のタグ「/p」の置換文字列「<C x>」", Report)
         Assert.Contains("7　行目のタグ「/p」の置換文字列「<C />」", Report)
-        ' チェック… from the top, through frmCheck: on 段 a block whose rows differ in context, then on 字.
+        ' チェック… through frmCheck, with sec folded, from the selected row (the last p): its /p, on the opened grid.
+        OnUi(Sub()
+                 GetType(frmMain).GetMethod("DanDGV_CellDoubleClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(Main, {Main.DanDGV, New DataGridViewCellEventArgs(0, 3)})
+                 Main.DanDGV.CurrentCell = Main.DanDGV(0, 4)
+             End Sub)
         Run("Check2Menu_Click")
         Dim Check As frmCheck = Nothing
         Dim Press As Func(Of Object, List(Of String)) = Function(A) WithAnswers(Sub() GetType(frmCheck).GetMethod("CheckDoButton_Click", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(Check, {Nothing, EventArgs.Empty}), A)
         OnUi(Sub()
                  Check = Main.OwnedForms.OfType(Of frmCheck).Single()
                  Assert.False(Main.Enabled)
+                 Check.CheckNowRadio.Checked = True
+             End Sub)
+        Assert.StartsWith("同じ条件で「置換文字列」が異なる箇所があります。", Assert.Single(Press(DialogResult.No)))
+        ' From the top: on 段 a block whose rows differ in context, then on 字.
+        OnUi(Sub()
+                 Assert.Equal({12}, Selected(Main.DanDGV))
+                 Assert.Equal(14, Main.DanDGV.Rows.Count)
+                 Check.CheckSentoRadio.Checked = True
                  g_XMLData(g_DanNo(5)).F15_KaisoUsed = "×"
              End Sub)
         Assert.StartsWith("ブロック指定するタグは、同じ階層名である必要があります。", Assert.Single(Press(DialogResult.No)))
