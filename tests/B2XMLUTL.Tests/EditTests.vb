@@ -9,6 +9,12 @@ Public Class EditTests
         "<sec id=""1""><title>One</title><p>Hello <em lang=""en"">big</em> world</p><p>Second</p></sec>" & vbLf &
         "<sec id=""2""><title>Two</title><p>Third</p></sec>" & vbLf & "</doc>" & vbLf
 
+    ' A subtree before two like secs. 段 rows: 0 doc, 1 front, 2 note, 3 /note, 4 /front, 5 sec, 6 h, 7 /h, 8 para, 9 /para, 10 /sec, 11 sec, … 17 /doc.
+    Private Const Front As String = "<doc><front><note>n</note></front><sec><h>A</h><para>a</para></sec><sec><h>B</h><para>b</para></sec></doc>"
+
+    ' Several inline children. 段 rows: 0 doc, 1 p, 2 /p, 3 p, 4 /p, 5 /doc; 字 rows: 0 em, 1 /em, 2 b, 3 /b, 4 em, 5 i, 6 /i, 7 u, 8 /u, 9 /em.
+    Private Const Several As String = "<doc><p>付録の段落。<em>注意</em>と<b kind=""x"">太字</b>です。</p><p>x<em>強<i>い</i>と<u>弱</u>い</em>。</p></doc>"
+
     Private Const Sty As String = "PARA 見出し {" & vbLf & "NEXT 本文" & vbLf & "}" & vbLf & "STYLE 太字 {" & vbLf & "}" & vbLf & "MACRO ruby(a,b) {" & vbLf & "}" & vbLf
 
     ''' <summary>Leaves no replace window and the hierarchy button as a new start finds it.</summary>
@@ -20,9 +26,9 @@ Public Class EditTests
     End Sub
 
     ''' <summary>Loads the test XML through File > New; returns its folder.</summary>
-    Private Shared Function Load() As String
+    Private Shared Function Load(Optional ByVal Text As String = Xml) As String
         Dim Folder As String = NewFolder()
-        Dim XmlFile As String = WriteText(Folder, "doc.xml", Xml)
+        Dim XmlFile As String = WriteText(Folder, "doc.xml", Text)
         OnUi(AddressOf StartMain)
         Assert.Empty(WithAnswers(Sub() Handler(Main, "NewMenu_Click"), XmlFile))
         Return Folder
@@ -41,6 +47,21 @@ Public Class EditTests
     Private Shared Sub Press(ByVal Row As Integer, Optional ByVal Button As String = "UsedButton")
         Main.DanDGV.CurrentCell = Main.DanDGV(3, Row)
         Handler(Main, Button & "_Click")
+    End Sub
+
+    ''' <summary>Loads Front, makes h and /h a block, folds front and marks the first sec's h to /para (grid rows 3 to 6).</summary>
+    Private Shared Sub FoldAndMark()
+        Load(Front)
+        Assert.Empty(WithAnswers(
+            Sub()
+                Main.TabControl.SelectedIndex = 1
+                g_frmRep.ReplaceTextBox.Text = "<""H"">$1"
+                Main.DanDGV.CurrentCell = Main.DanDGV(5, 6)
+                Main.DanDGV(5, 7).Selected = True
+                g_frmRep.SetUpButton.PerformClick()
+                DoubleClick("Dan", 0, 1)
+                Press(3) : Press(6)
+            End Sub))
     End Sub
 
     ''' <summary>Types Text into Box, a character message each, as the keyboard does.</summary>
@@ -129,10 +150,20 @@ Public Class EditTests
         Assert.Empty(WithAnswers(
             Sub()
                 Main.TabControl.SelectedIndex = 1
+                g_frmRep.ReplaceTextBox.Text = "<""S"">"
+                Main.DanDGV.CurrentCell = Main.DanDGV(5, 1)
+                g_frmRep.SetUpButton.PerformClick()
                 DoubleClick("Dan", 0, 1)
             End Sub))
         Assert.Equal({"- doc", "+ sec", "- sec", "title", "/title", "p", "/p", "/sec", "/doc"}, Col(1, 0))
         Assert.Equal({"×", "－", "×", "×", "×", "×", "×", "×", "×"}, Used())
+        ' Folded, the second sec's own attribute makes its 置換 (a copy of the first's) a rule of its own.
+        Assert.Empty(WithAnswers(
+            Sub()
+                TickFirstAttribute(New List(Of String))
+                DoubleClick("Dan", 2, 2)
+            End Sub))
+        Assert.Equal("0", g_XMLData(g_DanNo(9)).F16_CellColor)
         Dim Shown As List(Of String) = WithAnswers(
             Sub()
                 DoubleClick("Dan", 0, 1)
@@ -151,6 +182,9 @@ Public Class EditTests
         Assert.Equal("id=""1""", g_XMLData(1).F7_Zokusei)
         Assert.Equal("○", Used()(4))
         OnUi(Sub() Assert.Equal("階層終了", Main.UsedButton.Text))
+        ' ... and after the second one.
+        Load(Several)
+        Assert.Equal({"付録の段落。注意と太字です。"}, WithAnswers(Sub() DoubleClick("Dan", 1, 1)))
     End Sub
 
     <Fact>
@@ -168,6 +202,8 @@ Public Class EditTests
         Assert.Equal({"lang=""en"""}, Items)
         Assert.Equal({"lang=""en""", "－"}, Col(2, 2))
         Assert.Equal("lang=""en""", g_XMLData(g_JINo(0)).F7_Zokusei)
+        Load(Several)
+        Assert.Equal({"強いと弱い"}, WithAnswers(Sub() DoubleClick("Ji", 1, 4)))
     End Sub
 
     <Fact>
@@ -191,6 +227,10 @@ Public Class EditTests
         Assert.Equal({"×(▼title)", "title(▲title)"}, Used().Skip(2).Take(2))
         Assert.Equal({"×(▼title)", "title(▲title)"}, Used().Skip(10).Take(2))
         Assert.Equal({"p", "title"}, Names())
+        ' With a subtree folded above, as unfolded: the likes follow, and the block's /h takes the start.
+        FoldAndMark()
+        Assert.Equal({"×(▼h)", "↑", "h", "h(▲h)", "×", "×", "×(▼h)", "↑", "h", "h(▲h)", "×", "×"}, Used().Skip(3))
+        Assert.Equal("×(▼h)", g_XMLData(g_DanNo(7)).F15_KaisoUsed)
     End Sub
 
     <Fact>
@@ -237,6 +277,19 @@ Public Class EditTests
         Assert.All(Used(), Sub(U) Assert.Equal("×", U))
         Assert.All(g_XMLData, Sub(D) Assert.Equal("", D.F17_KaisoName & ""))
         Assert.Empty(Names())
+        ' Folded above, as unfolded: a middle row, then the rows from the end down to the next block's start, with their likes.
+        FoldAndMark()
+        Assert.Empty(WithAnswers(
+            Sub()
+                Press(5, "UnUsedButton")
+                Main.DanDGV.CurrentCell = Main.DanDGV(3, 6)
+                For Each R As Integer In {7, 8, 9}
+                    Main.DanDGV(3, R).Selected = True
+                Next
+                Handler(Main, "UnUsedButton_Click")
+            End Sub))
+        Assert.Equal({"×(▼h)", "↑", "×", "×(▲h)", "×", "×", "×(▼h)", "↑", "×", "×(▲h)", "×", "×"}, Used().Skip(3))
+        Assert.Equal("×(▼h)", g_XMLData(g_DanNo(13)).F15_KaisoUsed)
     End Sub
 
     <Fact>
@@ -354,6 +407,20 @@ Public Class EditTests
         Assert.All(Col(1, 4), Sub(B) Assert.Equal("－", B))
         Assert.Equal({"<S B>$1", "↑"}, Col(2, 4))
         Assert.Equal({"●", "○"}, Col(2, 3))
+        ' The block is released; two 字 rules are not released at once, as on the 段 grid.
+        Shown = WithAnswers(
+            Sub()
+                g_frmRep.ReleaseButton.PerformClick()
+                For Each Row As Integer In {0, 1}
+                    g_frmRep.ReplaceTextBox.Text = "<S " & Row & ">"
+                    Main.JiDGV.CurrentCell = Main.JiDGV(4, Row)
+                    g_frmRep.SetUpButton.PerformClick()
+                Next
+                Main.JiDGV(4, 0).Selected = True
+                g_frmRep.ReleaseButton.PerformClick()
+            End Sub)
+        Assert.Equal({"複数の設定を解除することはできません。"}, Shown)
+        Assert.Equal({"<S 0>", "<S 1>"}, Col(2, 4))
     End Sub
 
     <Fact>
