@@ -191,7 +191,7 @@ Partial Public Class frmMain
             Dim SelctCol As Integer = 0
 
             F_GetSelectDataGridRow(TabControl.SelectedIndex, SelectRow, SelctCol)
-            StartSelectRow = SelectRow
+            StartSelectRow = g_XMLBaseDataSet.Tables(g_DataTableName(TabControl.SelectedIndex)).Rows(SelectRow).Item("DanJiNo")
             ' Only the 段 tab rebuilds g_XMLData from its data and redraws before checking; the 字
             ' tab is checked as it stands.
             If TabControl.SelectedIndex = 1 Then

@@ -391,7 +391,7 @@ Partial Public Class frmMain
                     g_XMLData(wDanjiNo).F15_KaisoUsed = "○" & wStrSQL
 
                 ElseIf F_POPSet(wDanjiNo, wRow) = True Then
-                    F_RefreshColorBetween(wDanjiNo, wRow, 1, 0)
+                    F_RefreshColorBetween(dtToTagName.Rows(wDanjiNo)("DanJiNo"), dtToTagName.Rows(wRow)("DanJiNo"), 1, 0)
 
                     Call F_ViewGridDanJi(1, wKaisoMotoRowNo, wSelectIndexMoto, 1, True, -1)
 

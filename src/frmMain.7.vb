@@ -413,7 +413,7 @@ Partial Public Class frmMain
                 End If
                 'あなめなら実行
                 Call F_Anaume(1)
-                Call F_RefreshColorBetween(newStartCnt, newEndCnt, 1, 0)
+                Call F_RefreshColorBetween(newTBL.Rows(newStartCnt)("DanJiNo"), newTBL.Rows(newEndCnt)("DanJiNo"), 1, 0)
                 '表示
                 Call F_ViewGridDanJi(1, newStartCnt, tmpEndCnt, 1, False, -1)
             End With

@@ -12,6 +12,9 @@ Public Class EditTests
     ' A subtree before two like secs. 段 rows: 0 doc, 1 front, 2 note, 3 /note, 4 /front, 5 sec, 6 h, 7 /h, 8 para, 9 /para, 10 /sec, 11 sec, … 17 /doc.
     Private Const Front As String = "<doc><front><note>n</note></front><sec><h>A</h><para>a</para></sec><sec><h>B</h><para>b</para></sec></doc>"
 
+    ' Two paras after a subtree. 段 rows: 0 doc, 1 front, 2 note, 3 /note, 4 /front, 5 sec, 6 para, 7 /para, 8 para, 9 /para, 10 /sec, 11 /doc.
+    Private Const Paras As String = "<doc><front><note>n</note></front><sec><para>a</para><para>b</para></sec></doc>"
+
     ' Several inline children. 段 rows: 0 doc, 1 p, 2 /p, 3 p, 4 /p, 5 /doc; 字 rows: 0 em, 1 /em, 2 b, 3 /b, 4 em, 5 i, 6 /i, 7 u, 8 /u, 9 /em.
     Private Const Several As String = "<doc><p>付録の段落。<em>注意</em>と<b kind=""x"">太字</b>です。</p><p>x<em>強<i>い</i>と<u>弱</u>い</em>。</p></doc>"
 
@@ -290,6 +293,29 @@ Public Class EditTests
             End Sub))
         Assert.Equal({"×(▼h)", "↑", "×", "×(▲h)", "×", "×", "×(▼h)", "↑", "×", "×(▲h)", "×", "×"}, Used().Skip(3))
         Assert.Equal("×(▼h)", g_XMLData(g_DanNo(13)).F15_KaisoUsed)
+        ' Folded above, the rows whose context changes are recoloured: a copy of an earlier rule is not saved (colour 1).
+        Dim Colours As Func(Of String) = Function() String.Join("", g_DanNo.Select(Function(N) g_XMLData(N).F16_CellColor))
+        Load(Paras)
+        Assert.Empty(WithAnswers(
+            Sub()
+                Main.TabControl.SelectedIndex = 1
+                For Each Rule In {({"6", "<""P"">$1"}), ({"7", "<C />"})}
+                    g_frmRep.ReplaceTextBox.Text = Rule(1)
+                    Main.DanDGV.CurrentCell = Main.DanDGV(5, CInt(Rule(0)))
+                    g_frmRep.SetUpButton.PerformClick()
+                Next
+                DoubleClick("Dan", 0, 1)
+                Press(3) : Press(5)
+            End Sub))
+        Assert.Equal("000000000000", Colours())
+        Assert.Empty(WithAnswers(
+            Sub()
+                Main.DanDGV.CurrentCell = Main.DanDGV(3, 3)
+                Main.DanDGV(3, 4).Selected = True
+                Main.DanDGV(3, 5).Selected = True
+                Handler(Main, "UnUsedButton_Click")
+            End Sub))
+        Assert.Equal("000000000100", Colours())
     End Sub
 
     <Fact>

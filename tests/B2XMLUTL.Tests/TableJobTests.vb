@@ -215,11 +215,15 @@ Public Class TableJobTests
         Dim Report As String = Opened(Copy)
         Assert.Contains("9　行目のタグ「/p」の置換文字列「<C x>」", Report)
         Assert.Contains("7　行目のタグ「/p」の置換文字列「<C />」", Report)
-        ' チェック… through frmCheck, with sec folded, from the selected row (the last p): its /p, on the opened grid.
-        OnUi(Sub()
-                 GetType(frmMain).GetMethod("DanDGV_CellDoubleClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(Main, {Main.DanDGV, New DataGridViewCellEventArgs(0, 3)})
-                 Main.DanDGV.CurrentCell = Main.DanDGV(0, 4)
-             End Sub)
+        ' With sec folded, from the selected row (the last p): its /p, on the opened grid; by チェック実行, then by チェック… through frmCheck.
+        Dim Fold As Action = Sub() OnUi(Sub()
+                                             GetType(frmMain).GetMethod("DanDGV_CellDoubleClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(Main, {Main.DanDGV, New DataGridViewCellEventArgs(0, 3)})
+                                             Main.DanDGV.CurrentCell = Main.DanDGV(0, 4)
+                                         End Sub)
+        Fold()
+        Assert.Single(Run("CheckDoMenu_Click", DialogResult.No))
+        OnUi(Sub() Assert.Equal({12}, Selected(Main.DanDGV)))
+        Fold()
         Run("Check2Menu_Click")
         Dim Check As frmCheck = Nothing
         Dim Press As Func(Of Object, List(Of String)) = Function(A) WithAnswers(Sub() GetType(frmCheck).GetMethod("CheckDoButton_Click", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(Check, {Nothing, EventArgs.Empty}), A)
