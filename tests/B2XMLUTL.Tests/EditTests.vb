@@ -52,6 +52,13 @@ Public Class EditTests
         Handler(Main, Button & "_Click")
     End Sub
 
+    ''' <summary>Sets Text as the replacement of Row of the 段 or 字 grid, through the replace window's 設定.</summary>
+    Private Shared Sub SetRule(ByVal Grid As DataGridView, ByVal Row As Integer, ByVal Text As String)
+        g_frmRep.ReplaceTextBox.Text = Text
+        Grid.CurrentCell = Grid(If(Grid Is Main.DanDGV, 5, 4), Row)
+        g_frmRep.SetUpButton.PerformClick()
+    End Sub
+
     ''' <summary>Loads Front, makes h and /h a block, folds front and marks the first sec's h to /para (grid rows 3 to 6).</summary>
     Private Shared Sub FoldAndMark()
         Load(Front)
@@ -153,9 +160,7 @@ Public Class EditTests
         Assert.Empty(WithAnswers(
             Sub()
                 Main.TabControl.SelectedIndex = 1
-                g_frmRep.ReplaceTextBox.Text = "<""S"">"
-                Main.DanDGV.CurrentCell = Main.DanDGV(5, 1)
-                g_frmRep.SetUpButton.PerformClick()
+                SetRule(Main.DanDGV, 1, "<""S"">")
                 DoubleClick("Dan", 0, 1)
             End Sub))
         Assert.Equal({"- doc", "+ sec", "- sec", "title", "/title", "p", "/p", "/sec", "/doc"}, Col(1, 0))
@@ -299,11 +304,8 @@ Public Class EditTests
         Assert.Empty(WithAnswers(
             Sub()
                 Main.TabControl.SelectedIndex = 1
-                For Each Rule In {({"6", "<""P"">$1"}), ({"7", "<C />"})}
-                    g_frmRep.ReplaceTextBox.Text = Rule(1)
-                    Main.DanDGV.CurrentCell = Main.DanDGV(5, CInt(Rule(0)))
-                    g_frmRep.SetUpButton.PerformClick()
-                Next
+                SetRule(Main.DanDGV, 6, "<""P"">$1")
+                SetRule(Main.DanDGV, 7, "<C />")
                 DoubleClick("Dan", 0, 1)
                 Press(3) : Press(5)
             End Sub))
@@ -402,16 +404,12 @@ Public Class EditTests
         Dim Shown As List(Of String) = WithAnswers(
             Sub()
                 Main.TabControl.SelectedIndex = 1
-                g_frmRep.ReplaceTextBox.Text = "<""H"">$1"
-                Main.DanDGV.CurrentCell = Main.DanDGV(5, 2)
-                g_frmRep.SetUpButton.PerformClick()
+                SetRule(Main.DanDGV, 2, "<""H"">$1")
                 g_frmRep.OutSubjectButton.PerformClick()
                 Main.DanDGV.CurrentCell = Main.DanDGV(5, 4)
                 Main.DanDGV(5, 5).Selected = True
                 g_frmRep.SetUpButton.PerformClick()
-                Main.DanDGV.CurrentCell = Main.DanDGV(5, 10)
-                g_frmRep.ReplaceTextBox.Text = "<""T"">$1"
-                g_frmRep.SetUpButton.PerformClick()
+                SetRule(Main.DanDGV, 10, "<""T"">$1")
             End Sub, DialogResult.Yes)
         Assert.Equal({"設定済みのタグを上書きしますか？"}, Shown)
         ' Both titles take the rule, every p with its end tag becomes a block.
@@ -437,11 +435,8 @@ Public Class EditTests
         Shown = WithAnswers(
             Sub()
                 g_frmRep.ReleaseButton.PerformClick()
-                For Each Row As Integer In {0, 1}
-                    g_frmRep.ReplaceTextBox.Text = "<S " & Row & ">"
-                    Main.JiDGV.CurrentCell = Main.JiDGV(4, Row)
-                    g_frmRep.SetUpButton.PerformClick()
-                Next
+                SetRule(Main.JiDGV, 0, "<S 0>")
+                SetRule(Main.JiDGV, 1, "<S 1>")
                 Main.JiDGV(4, 0).Selected = True
                 g_frmRep.ReleaseButton.PerformClick()
             End Sub)
@@ -459,15 +454,11 @@ Public Class EditTests
                 TickFirstAttribute(New List(Of String))
                 DoubleClick("Dan", 2, 9)
                 Press(1) : Press(8)
-                For Each Rule In {({"2", "<""H"">$1"}), ({"9", "<""S"">$ATTRVAL[sec/id]"}), ({"4", g_TAISYOGAI})}
-                    g_frmRep.ReplaceTextBox.Text = Rule(1)
-                    Main.DanDGV.CurrentCell = Main.DanDGV(5, CInt(Rule(0)))
-                    g_frmRep.SetUpButton.PerformClick()
-                Next
+                SetRule(Main.DanDGV, 2, "<""H"">$1")
+                SetRule(Main.DanDGV, 9, "<""S"">$ATTRVAL[sec/id]")
+                SetRule(Main.DanDGV, 4, g_TAISYOGAI)
                 Main.TabControl.SelectedIndex = 2
-                g_frmRep.ReplaceTextBox.Text = "<S B>$1"
-                Main.JiDGV.CurrentCell = Main.JiDGV(4, 0)
-                g_frmRep.SetUpButton.PerformClick()
+                SetRule(Main.JiDGV, 0, "<S B>$1")
             End Sub))
         Dim Before As String()() = {Col(1, 2), Col(1, 3), Col(1, 5), Col(2, 4)}
         Dim Shown As List(Of String) = WithAnswers(Sub() Handler(Main, "SaveMenu_Click"), DialogResult.Yes, B2x)
