@@ -50,6 +50,8 @@ Public Class frmAttri
                 Next
             Next
         Catch ex As Exception
+            MessageBox.Show("属性を読み込めませんでした。", g_AppliTitle, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+            SetButton.Enabled = False
         End Try
     End Sub
 
@@ -178,6 +180,8 @@ Public Class frmAttri
             Exit Sub
 
         Catch ex As Exception
+            g_frmProgress.Visible = False
+            MessageBox.Show("属性の設定に失敗しました。", g_AppliTitle, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
             Exit Sub
         Finally
             '操作（INPUT）を可能にする

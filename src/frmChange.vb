@@ -505,7 +505,9 @@ Public Class frmChange
                 If g_gblnCancelFlag Then Exit Sub
 
             Catch ex As Exception
-
+                g_frmProgress.Visible = False
+                MessageBox.Show(ChangeComboBox.Text & "に失敗しました。", g_AppliTitle, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+                Exit Sub
             Finally
                 'プログレスバー　閉じる
                 g_frmProgress.ProgBar.Value = g_frmProgress.ProgBar.Maximum

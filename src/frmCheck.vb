@@ -206,6 +206,7 @@ Public Class frmCheck
                     MessageBoxButtons.OK, MessageBoxIcon.Information)
 
         Catch ex As Exception
+            MessageBox.Show("チェックの処理に失敗しました。", g_AppliTitle, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
         Finally
             ' Keeps the main window disabled on every path through the Try.
             frmMain.Enabled = False

@@ -119,7 +119,11 @@ Public Class frmKaiName
             g_frmProgress.F_ViewProgBar("")
             If g_gblnCancelFlag = True Then Exit Sub
             'DataTable
-            Call F_KaisoKakikae(CInt(DataRow("DanjiNo")), strKaisoKen, strKaisoChi)
+            If F_KaisoKakikae(CInt(DataRow("DanjiNo")), strKaisoKen, strKaisoChi) = False Then
+                g_frmProgress.Visible = False
+                MessageBox.Show("階層名の変更に失敗しました。", g_AppliTitle, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+                Exit Sub
+            End If
             g_frmProgress.F_ViewProgBar("")
             If g_gblnCancelFlag = True Then Exit Sub
 
@@ -129,7 +133,9 @@ Public Class frmKaiName
             If g_gblnCancelFlag = True Then Exit Sub
 
         Catch ex As Exception
-
+            g_frmProgress.Visible = False
+            MessageBox.Show("階層名の変更に失敗しました。", g_AppliTitle, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+            Exit Sub
         Finally
             g_frmProgress.ProgBar.Value = g_frmProgress.ProgBar.Maximum
             g_frmProgress.Refresh()

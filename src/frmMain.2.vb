@@ -528,7 +528,7 @@ Partial Public Class frmMain
         ' non-empty.
         strErr = ""
 
-        ' Any exception from saving or showing the form is swallowed, and if saving throws,
+        ' An exception from saving or showing the form is reported, and if saving throws,
         ' frmChange is not shown.
         Try
 
@@ -593,9 +593,10 @@ Partial Public Class frmMain
             frmChange.ShowDialog()
 
         Catch ex As Exception
-
+            MessageBox.Show("置換定義画面の表示に失敗しました。", g_AppliTitle, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
         Finally
             '置換定義画面を閉じる
+            frmChange.Dispose()
             frmChange = Nothing
 
         End Try
@@ -618,6 +619,7 @@ Partial Public Class frmMain
             frmTable.ShowDialog()
 
             'テーブル結合画面を閉じる
+            frmTable.Dispose()
             frmTable = Nothing
 
         Catch ex As Exception

@@ -227,6 +227,11 @@ Partial Public Class frmMain
                 Exit Sub
             End If
         Catch ex As Exception
+            g_frmProgress.Visible = False
+            MessageBox.Show("XMLファイルを読み込めませんでした。", g_AppliTitle, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+            'データクリア
+            Call F_SetMainDefault(0)
+            Exit Sub
         Finally
             'プログレスバーのクローズ
             g_frmProgress.ProgBar.Value = g_frmProgress.ProgBar.Maximum()
@@ -565,6 +570,11 @@ Partial Public Class frmMain
                 Exit Sub
             End If
         Catch ex As Exception
+            g_frmProgress.Visible = False
+            MessageBox.Show("変換テーブルファイルとXMLファイルを読み込めませんでした。", g_AppliTitle, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+            'データクリア
+            Call F_SetMainDefault(0)
+            Exit Sub
         Finally
             'プログレスバーのクローズ
             g_frmProgress.ProgBar.Value = g_frmProgress.ProgBar.Maximum()
@@ -590,10 +600,10 @@ Partial Public Class frmMain
             g_KihonDbClickFLG2 = 1
         End Try
 
-        ' Reached only when the Try block runs to its end or throws. Every Exit Sub inside it
-        ' leaves after Finally, so a failed or cancelled load never shows this prompt. When the
-        ' block completes, g_NonTagFLG tells whether F_LoadB2XKihon or F_AddUnusedTable found
-        ' lines that match nothing.
+        ' Reached only when the Try block runs to its end. Every Exit Sub inside it, the Catch's
+        ' included, leaves after Finally, so a failed or cancelled load never shows this prompt.
+        ' When the block completes, g_NonTagFLG tells whether F_LoadB2XKihon or F_AddUnusedTable
+        ' found lines that match nothing.
         If g_NonTagFLG = True Then
             Result = MessageBox.Show("XMLファイルに存在しないタグは、画面に表示できないため編集できません。" & vbCrLf & _
                                      "ただし、保存時にテーブルの最後に付加することができます。" & vbCrLf & _

@@ -78,7 +78,9 @@ Partial Public Class frmMain
         Try
             If F_ExistFile(g_HelpFile, True) Then
                 'ヘルプファイルを開く
-                F_OpenFile(g_HelpFile)
+                If F_OpenFile(g_HelpFile) = False Then
+                    MessageBox.Show("操作説明書を開けませんでした。", g_AppliTitle, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+                End If
             End If
         Catch ex As Exception
         End Try
@@ -277,6 +279,9 @@ STARTCHECK:
                 g_frmRep.Enabled = True
             End If
         Catch ex As Exception
+            If g_ReplaceFormFlG Then
+                g_frmRep.Enabled = True
+            End If
             MessageBox.Show("チェックの処理に失敗しました。", g_AppliTitle, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
         End Try
 
@@ -288,6 +293,7 @@ STARTCHECK:
 
             frm = New frmMakeFilter
             frm.ShowDialog()
+            frm.Dispose()
             frm = Nothing
         Catch ex As Exception
         End Try

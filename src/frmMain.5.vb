@@ -680,14 +680,13 @@ Partial Public Class frmMain
                     End If
                 ElseIf e.ColumnIndex = 1 Then
                     If .Rows(e.RowIndex).Cells(1).Value.ToString = "有" Then
-                        XInx = g_JINo(e.RowIndex)
+                        XInx = CInt(MyDR.Item("XMLNo"))
 
                         NeiyoSyousai = g_XMLData(XInx).F18_NaiyoSyosai
                         NeiyoSyousai = Replace(NeiyoSyousai, "／■□■／／■■■／", "")
                         NeiyoSyousai = Replace(NeiyoSyousai, "／■□■／", "")
 
-                        ' Same content walk as in the 段 grid. Here the start entry comes from
-                        ' g_JINo by grid row rather than from the row's XMLNo column.
+                        ' Same content walk as in the 段 grid, from the row's XMLNo column.
                         If InStr(1, NeiyoSyousai, "／■■■／") > 0 Then
                             strmessage = Split(NeiyoSyousai, "／■■■／")
                             MessageBox.Show(strmessage(0), _

@@ -412,6 +412,7 @@ Partial Public Class frmMain
             F_RIYOSURU = True
 
         Catch ex As Exception
+            MessageBox.Show("階層利用の設定に失敗しました。", g_AppliTitle, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
             F_RIYOSURU = False
         End Try
 

@@ -201,7 +201,7 @@ Partial Public Class frmMain
 
                                     If g_XMLData(xNo).F8_Block = ChrW(9679) Then '●
                                         Dim K As Integer
-                                        For K = newStartCnt + 1 To g_DanNo(UBound(g_DanNo))
+                                        For K = newStartCnt + 1 To newTBL.Rows.Count - 1
                                             Dr = newTBL.Rows(K)
                                             tmpNo = Dr("XMLNo")
                                             If g_XMLData(tmpNo).F8_Block <> ChrW(9675) Then Exit For '丸
@@ -350,7 +350,7 @@ Partial Public Class frmMain
                             If g_XMLData(xNo).F8_Block = ChrW(9679) Then '●
                                 Dim KK As Integer
                                 Dim xNo3 As Integer
-                                For KK = newStartCnt + 1 To g_DanNo(UBound(g_DanNo))
+                                For KK = newStartCnt + 1 To newTBL.Rows.Count - 1
                                     Dr = newTBL.Rows(KK)
                                     xNo3 = Dr("XMLNo")
                                     If g_XMLData(xNo3).F8_Block <> ChrW(9675) Then Exit For '丸
@@ -364,7 +364,7 @@ Partial Public Class frmMain
                             If g_XMLData(xNo).F8_Block = ChrW(9679) Then '●
                                 Dim KK As Integer
                                 Dim xNo3 As Integer
-                                For KK = newStartCnt + 1 To g_DanNo(UBound(g_DanNo))
+                                For KK = newStartCnt + 1 To newTBL.Rows.Count - 1
                                     Dr = newTBL.Rows(KK)
                                     xNo3 = Dr("XMLNo")
                                     If g_XMLData(xNo3).F8_Block <> ChrW(9675) Then Exit For '丸
@@ -390,7 +390,7 @@ Partial Public Class frmMain
 
                             g_XMLData(xNo4).F15_KaisoUsed = newKaisoN
                             If g_XMLData(xNo4).F8_Block = ChrW(9679) Then '●
-                                For J = Dr("DanJiNo") + 1 To g_DanNo(UBound(g_DanNo))
+                                For J = Dr("DanJiNo") + 1 To UBound(g_DanNo)
                                     tmpNo = g_DanNo(J)
                                     If g_XMLData(tmpNo).F8_Block <> ChrW(9675) Then Exit For '丸
                                     g_XMLData(tmpNo).F15_KaisoUsed = ChrW(215) & newKaisoName3 'さらに表示
@@ -401,7 +401,7 @@ Partial Public Class frmMain
 
                             g_XMLData(xNo4).F15_KaisoUsed = newKaisoN
                             If g_XMLData(xNo4).F8_Block = ChrW(9679) Then '●
-                                For J = Dr("DanJiNo") + 1 To g_DanNo(UBound(g_DanNo))
+                                For J = Dr("DanJiNo") + 1 To UBound(g_DanNo)
                                     tmpNo = g_DanNo(J)
                                     If g_XMLData(tmpNo).F8_Block <> ChrW(9675) Then Exit For '丸
                                     g_XMLData(tmpNo).F15_KaisoUsed = ChrW(215) 'さらに表示
@@ -417,10 +417,12 @@ Partial Public Class frmMain
                 '表示
                 Call F_ViewGridDanJi(1, newStartCnt, tmpEndCnt, 1, False, -1)
             End With
-            ' Reached only when nothing above threw. An exception is swallowed by the Catch below,
-            ' which leaves changes already written in place and the button text as it was.
+            ' Reached only when nothing above threw. An exception is reported by the Catch below,
+            ' which shows the changes already written and leaves the button text as it was.
             UsedButton.Text = g_PUSHName
         Catch ex As Exception
+            MessageBox.Show("階層利用の解除に失敗しました。", g_AppliTitle, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+            Call F_ViewGridDanJi(1, 0, 0, 1, False, -1)
         End Try
     End Sub
 
@@ -471,6 +473,7 @@ Partial Public Class frmMain
                 Dim obj As New frmKaiName
                 obj.RowIndex = .SelectedCells(0).RowIndex
                 obj.ShowDialog()
+                obj.Dispose()
                 obj = Nothing
             End With
         Catch ex As Exception

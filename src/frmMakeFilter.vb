@@ -94,7 +94,7 @@ Public Class frmMakeFilter
             End If
 
         Catch ex As Exception
-
+            MessageBox.Show("フィルタープログラムは作成できませんでした。" + ControlChars.NewLine + "設定内容を確認してください。", g_AppliTitle, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
         Finally
             ' This also runs after the Exit Sub inside Try. The checks before Try skip it.
             Me.Focus()

@@ -683,10 +683,11 @@ Public Class frmReplace
             wkStartRow = wkStartRow2
             wkStartCol = wkStartCol2
         Catch ex As Exception
-
+            g_frmProgress.Visible = False
+            MessageBox.Show("設定に失敗しました。", g_AppliTitle, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
         Finally
             ' Exit Sub inside Try still runs this Finally, so every early return, cancel or
-            ' swallowed exception restores the bar, the enabled state, the scrollbars and the
+            ' reported exception restores the bar, the enabled state, the scrollbars and the
             ' scroll position.
             g_frmProgress.ProgBar.Value = g_frmProgress.ProgBar.Maximum
             g_frmProgress.Refresh()

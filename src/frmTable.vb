@@ -133,6 +133,7 @@ Public Class frmTable
 
         Catch ex As System.Exception
             'エラー処理
+            MessageBox.Show("テーブルを合成できませんでした。", g_AppliTitle, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
         End Try
     End Sub
 

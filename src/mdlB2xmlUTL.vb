@@ -174,7 +174,7 @@ Module mdlB2xmlUTL
 
             g_NonTagTableFile = g_B2xmlUTLTempFolder & "編集不可能なタグ.txt"
 
-        
+            Return True
         Catch ex As Exception
 
         End Try
@@ -218,10 +218,10 @@ Module mdlB2xmlUTL
         ' Only \_ followed by a lowercase letter is converted.
         Dim ptn2 As String = "(^|[^\\])\\_([a-z])"
         Dim strRead As String
+        Dim sr As New System.IO.StreamReader(repFile, System.Text.Encoding.Default)
+
         ' The output file is overwritten, and both files use the system ANSI code page.
         Dim sw As New System.IO.StreamWriter(newFile, False, System.Text.Encoding.Default)
-
-        Dim sr As New System.IO.StreamReader(repFile, System.Text.Encoding.Default)
 
         strRead = sr.ReadLine
 
@@ -280,8 +280,8 @@ Module mdlB2xmlUTL
 
         enc = F_GetEncoding(TempStyleName)
         'StyleTagファイルのOPEN
-        Dim sWrite As New System.IO.StreamWriter(TempTextName, True, System.Text.Encoding.Default)
         Dim sRead As New System.IO.StreamReader(TempStyleName, enc)
+        Dim sWrite As New System.IO.StreamWriter(TempTextName, True, System.Text.Encoding.Default)
         Try
             Dim strOneLine As String
             Dim strBUF As String

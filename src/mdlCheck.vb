@@ -414,7 +414,7 @@ Module mdlCheck
                                     '行間ブロック処理用
                                     For j = 1 To FromR
                                         '終了行が最終を超えているか？
-                                        If FromR < Mrow + j Then
+                                        If FromR < Mrow + j Or FromR < Wrow + j Then
                                             Exit For
                                         End If
 

@@ -469,9 +469,9 @@ Module mdlLoadSave
         F_MakeFile(ErrTagOutFile)
 
         Try
+            Dim SR As New StreamReader(B2xTableFile, System.Text.Encoding.Default)
             ' ErrTagOutFile is overwritten, not appended to.
             Dim SW As New StreamWriter(ErrTagOutFile, False, System.Text.Encoding.Default)
-            Dim SR As New StreamReader(B2xTableFile, System.Text.Encoding.Default)
             Try
                 LineText = SR.ReadLine()
                 Do Until LineText Is Nothing
@@ -641,7 +641,8 @@ Module mdlLoadSave
                         DelKaiso = KaisoCurrent
                     End If
                     '階層と開始終了タグが適合する場合
-                    If (B2xTableData(J).F3_KaisoName = DelKaiso Or B2xTableData(J).F3_KaisoName = "") And _
+                    If B2xTableData(J).F6_DanORJi = "段" And _
+                        (B2xTableData(J).F3_KaisoName = DelKaiso Or B2xTableData(J).F3_KaisoName = "") And _
                         (EndOrStartFlg = "0" And B2xTableData(J).F2_SentoTag = Sroate Or _
                         EndOrStartFlg = "1" And LCase(B2xTableData(J).F2_SentoTag) = LCase(Sroate & "_end")) Then
                         '前後にブロックがあるかどうかをチェックする
@@ -903,6 +904,8 @@ Module mdlLoadSave
                         RowText = Strings.Replace(RowText, vbTab, " ")
                         If Zokusei(I) = "" Or (Not Zokusei(I) = "" And CBool(InStr(1, RowText, Zokusei(I)) > 0)) Then
                             BlockFLG = True
+                        Else
+                            BlockFLG = False
                         End If
                     ElseIf EndOrStartFlg = "1" And BSeto = NodeName & "_end" Then
                         BlockFLG = True
@@ -3288,7 +3291,7 @@ Module mdlLoadSave
             NowSYU2 = F_KaishiRow()
             '開始行に相当する段部分の階層を取得する。
             If (NowSYU2 > -1) Then
-                KaiG2NonJotai = g_XMLData(NowSYU2).F15_KaisoUsed
+                KaiG2NonJotai = g_XMLData(CInt(DT.Rows(NowSYU2)("XMLNo"))).F15_KaisoUsed
             Else
                 KaiG2NonJotai = ""
             End If
@@ -3498,7 +3501,7 @@ Module mdlLoadSave
                                     '現在行がブロック起点である場合
                                     ' 一括してしまう
                                     If NowD2 = "●" Then
-                                        For M = I + 1 To g_DanNo(UBound(g_DanNo))
+                                        For M = I + 1 To UBound(g_DanNo)
                                             KaiNo = g_DanNo(M)
                                             NowD = g_XMLData(KaiNo).F8_Block
                                             If Not NowD = "○" Then
@@ -3609,7 +3612,7 @@ Module mdlLoadSave
 
                 If g_ALLKaisoNAMEList.Item(I).ToString = KName Then
                     g_ALLKaisoNAMEList.RemoveAt(I)
-                    Exit Function
+                    Return True
                 End If
             Next
             Return True
@@ -3642,8 +3645,7 @@ Module mdlLoadSave
         ' matched the same way against row EndNo, with context BeforeEnd. SetFLG 2 only copies the
         ' start row's context to matching start rows. SetFLG 1 sets the context on each pair and
         ' adds it to the rows between. SetFLG 0 removes BeforeEnd from them. Returns False when a
-        ' start is left without an end or the reverse; exceptions are swallowed and the same test
-        ' decides.
+        ' start is left without an end or the reverse, or on an exception.
         Dim NowRow As Integer
         Dim AllSyuryo As Integer
         Dim ALLKaiso As String
@@ -3743,7 +3745,7 @@ Module mdlLoadSave
                     If SetFLG = 2 And Not AllKAISTART = 0 Then
                         g_XMLData(AllKAISTART2).F15_KaisoUsed = KaisoName
                         If g_XMLData(AllKAISTART2).F8_Block = "●" Then
-                            For NowRowNo = AllKAISTART + 1 To g_DanNo(g_DanMax)
+                            For NowRowNo = AllKAISTART + 1 To g_DanMax
                                 NowRowNo1 = g_DanNo(NowRowNo)
                                 If Not g_XMLData(NowRowNo1).F8_Block = "○" Then
                                     Exit For
@@ -3810,7 +3812,7 @@ Module mdlLoadSave
                 End If
             Next
         Catch ex As Exception
-
+            Return False
         End Try
 
         If (Not AllKAISTART = 0 And A1 = 0) Or (Not A1 = 0 And AllKAISTART = 0) Then

@@ -493,8 +493,7 @@ Friend Module mdlReplace
                                         ' pattern rows that name an attribute. F7_Zokusei is
                                         ' cleared and then set from the tab-separated entries of
                                         ' the attribute content whose text occurs in the pattern's
-                                        ' attribute column. Zokusei holds the value read before
-                                        ' the clear.
+                                        ' attribute column, joined by tabs.
                                         If XmlHikakuData(index2, 3) <> "" Then
                                             'XMLの属性内容を配列に
                                             Retu3 = Split(ZokuseiNaiyou, vbTab)
@@ -502,10 +501,10 @@ Friend Module mdlReplace
                                             'XMLの属性内容の配数格納数ループ回数
                                             For Index3 = 0 To UBound(Retu3)
                                                 If InStr(1, XmlHikakuData(index2, 3), Retu3(Index3), CompareMethod.Binary) > 0 Then
-                                                    If Zokusei = "" Then
+                                                    If g_XMLData(dataSakiCount).F7_Zokusei = "" Then
                                                         g_XMLData(dataSakiCount).F7_Zokusei = Retu3(Index3) '属性
                                                     Else
-                                                        g_XMLData(dataSakiCount).F7_Zokusei = Zokusei & vbTab & Retu3(Index3) '属性
+                                                        g_XMLData(dataSakiCount).F7_Zokusei = g_XMLData(dataSakiCount).F7_Zokusei & vbTab & Retu3(Index3) '属性
                                                     End If
                                                 End If
                                             Next
@@ -1075,10 +1074,10 @@ Friend Module mdlReplace
                                                 'XMLの属性内容の配数格納数ループ回数
                                                 For Index3 = 0 To UBound(Retu3)
                                                     If InStr(1, XmlHikakuData(index2, 3), Retu3(Index3), CompareMethod.Binary) > 0 Then
-                                                        If Zokusei = "" Then
+                                                        If g_XMLData(dataSakiCount).F7_Zokusei = "" Then
                                                             g_XMLData(dataSakiCount).F7_Zokusei = Retu3(Index3) '属性
                                                         Else
-                                                            g_XMLData(dataSakiCount).F7_Zokusei = Zokusei & vbTab & Retu3(Index3) '属性
+                                                            g_XMLData(dataSakiCount).F7_Zokusei = g_XMLData(dataSakiCount).F7_Zokusei & vbTab & Retu3(Index3) '属性
                                                         End If
                                                     End If
                                                 Next

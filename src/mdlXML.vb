@@ -199,7 +199,7 @@ Module mdlXML
                         '段 と 字　の判定
 
                         '属性抽出
-                        If InStr(1, str_WkBefore3Line, "<" & str_NodeName & ">") > 0 Then
+                        If InStr(1, str_WkBefore3Line, "<" & str_NodeName & ">") = 1 Then
                             str_WkTag = ""
                             'attributeが存在しない場合（属性情報を空白セット）
                             str_WkTag = g_XMLDataKari(g_XCn).F7_Zokusei

@@ -18,6 +18,9 @@ Public Class EditTests
     ' Several inline children. 段 rows: 0 doc, 1 p, 2 /p, 3 p, 4 /p, 5 /doc; 字 rows: 0 em, 1 /em, 2 b, 3 /b, 4 em, 5 i, 6 /i, 7 u, 8 /u, 9 /em.
     Private Const Several As String = "<doc><p>付録の段落。<em>注意</em>と<b kind=""x"">太字</b>です。</p><p>x<em>強<i>い</i>と<u>弱</u>い</em>。</p></doc>"
 
+    ' Inline rows before the last ones. 段 rows: 0 doc, 1 a, 2 /a, 3 b, 4 /b, 5 /doc; 字 rows: 0 i, 1 /i.
+    Private Const Tail As String = "<doc><a>x<i>y</i></a><b>y</b></doc>"
+
     Private Const Sty As String = "PARA 見出し {" & vbLf & "NEXT 本文" & vbLf & "}" & vbLf & "STYLE 太字 {" & vbLf & "}" & vbLf & "MACRO ruby(a,b) {" & vbLf & "}" & vbLf
 
     ''' <summary>Leaves no replace window and the hierarchy button as a new start finds it.</summary>
@@ -239,6 +242,19 @@ Public Class EditTests
         FoldAndMark()
         Assert.Equal({"×(▼h)", "↑", "h", "h(▲h)", "×", "×", "×(▼h)", "↑", "h", "h(▲h)", "×", "×"}, Used().Skip(3))
         Assert.Equal("×(▼h)", g_XMLData(g_DanNo(7)).F15_KaisoUsed)
+        ' Rows taken out of a range come back, with their likes, when a start is set on one and the end on a row still in it.
+        Load()
+        Assert.Empty(WithAnswers(
+            Sub()
+                Main.TabControl.SelectedIndex = 1
+                Press(1) : Press(8)
+                Main.DanDGV.CurrentCell = Main.DanDGV(3, 5)
+                Main.DanDGV(3, 6).Selected = True
+                Handler(Main, "UnUsedButton_Click")
+                Press(5) : Press(4)
+                Assert.Equal("利用する", Main.UsedButton.Text)
+            End Sub))
+        Assert.Equal({"×", "×(▼sec)", "sec", "sec", "sec", "sec", "sec", "sec", "sec(▲sec)", "×(▼sec)", "sec", "sec", "sec", "sec", "sec(▲sec)", "×"}, Used())
     End Sub
 
     <Fact>
@@ -318,6 +334,20 @@ Public Class EditTests
                 Handler(Main, "UnUsedButton_Click")
             End Sub))
         Assert.Equal("000000000100", Colours())
+        ' The end of a range on a block start whose block runs to the last row: the block takes the change.
+        Load(Tail)
+        Assert.Empty(WithAnswers(
+            Sub()
+                Main.TabControl.SelectedIndex = 1
+                g_frmRep.ReplaceTextBox.Text = "<C />"
+                Main.DanDGV.CurrentCell = Main.DanDGV(5, 4)
+                Main.DanDGV(5, 5).Selected = True
+                g_frmRep.SetUpButton.PerformClick()
+                Press(1) : Press(4)
+                Press(4, "UnUsedButton")
+            End Sub))
+        Assert.Equal({"×", "×(▼a)", "a", "a", "×(▲a)", "↑"}, Used())
+        Assert.Equal("×(▲a)", g_XMLData(g_DanNo(5)).F15_KaisoUsed)
     End Sub
 
     <Fact>

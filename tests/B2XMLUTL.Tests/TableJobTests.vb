@@ -106,6 +106,11 @@ Public Class TableJobTests
         OnUi(Sub() Assert.Equal(g_AppliTitle & " - t[" & Path.Combine(Folder, "doc.xml") & "]", Main.Text))
         Assert.Equal(String.Join(vbCrLf, {"note" & vbTab & "p" & vbTab & "y", "<Para-rule>", "<""note""><M note>$1 : <""注"">$1", "</Para-rule>",
                                           "<Inline-rule>", "<M strong>$1 : <S 太字>$1", "</Inline-rule>", ""}), Opened(Copy).TrimStart(ChrW(&HFEFF)))
+        ' An inline block rule whose second tag names another attribute value matches nothing.
+        Dim Nested As String = WriteText(Folder, "nested.xml", "<doc><p>y<b>z</b>w</p><p>x<em><b kind=""x"">c</b></em>v</p></doc>")
+        Dim Block As String = WriteText(Folder, "block.b2x", String.Join(vbCrLf, {"doc\tp\ty", "p\tp\ty", "b\tc\ty", "em\tc\ty", "<Para-rule>", "</Para-rule>", "<Inline-rule>", "<M em>$1<M b kind=""y"">$2 : <S E>$1$2", "</Inline-rule>", ""}).Replace("\t", vbTab))
+        Run("OpenMenu_Click", DialogResult.No, Block, Nested, DialogResult.No)
+        Assert.Equal(New String() {"em|無|－|－|", "b|有|○|－|"}, Rows(2).Skip(2).Take(2))
     End Sub
 
     <Fact>
@@ -259,6 +264,16 @@ Public Class TableJobTests
         Assert.Equal(2, Shown.Count)
         Assert.EndsWith("もう一度、先頭行からチェックしますか？", Shown(0))
         Assert.Equal("「置換設定(字)」にチェック箇所はありませんでした。", Shown(1))
+        ' A block on the last 字 rows fills its like left blank above it.
+        OnUi(Sub()
+                 g_XMLData(g_JINo(0)).F9_ReplaceText = ""
+                 g_XMLData(g_JINo(1)).F9_ReplaceText = ""
+                 g_XMLData(g_JINo(2)).F8_Block = "●"
+                 g_XMLData(g_JINo(3)).F8_Block = "○"
+                 g_XMLData(g_JINo(3)).F9_ReplaceText = "↑"
+             End Sub)
+        Assert.Equal("「置換設定(字)」にチェック箇所はありませんでした。", Run("CheckDoMenu_Click", DialogResult.Yes).Last())
+        Assert.Equal({"●<S 強調>$1", "○↑"}, {0, 1}.Select(Function(N) g_XMLData(g_JINo(N)).F8_Block & g_XMLData(g_JINo(N)).F9_ReplaceText))
     End Sub
 
     <Fact>
