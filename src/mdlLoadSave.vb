@@ -137,20 +137,20 @@ Module mdlLoadSave
                     ' comment, or when it is a "#" comment that contains g_TAISYOGAI. F_DanKakiko
                     ' and F_JiKakiko write kept rules in that commented form.
                     If Not (LineText = "") And Not (Left(LineText, 1) = "#") Or _
-                       ((Left(LineText, 1) = "#") And CBool(InStr(1, LineText, g_TAISYOGAI) > 0)) Then
+                       ((Left(LineText, 1) = "#") And (InStr(1, LineText, g_TAISYOGAI) > 0)) Then
                         ' Section ends are tested before counting and section starts after it. So
                         ' neither the opening nor the closing tag line is counted as a rule.
-                        If CBool(InStr(1, LCase(LineText), "</para-rule>") > 0) And KaisoFlg = 2 Then
+                        If (InStr(1, LCase(LineText), "</para-rule>") > 0) And KaisoFlg = 2 Then
                             KaisoFlg = 3
-                        ElseIf CBool(InStr(1, LCase(LineText), "</inline-rule>") > 0) And KaisoFlg = 4 Then
+                        ElseIf (InStr(1, LCase(LineText), "</inline-rule>") > 0) And KaisoFlg = 4 Then
                             KaisoFlg = 5
                         End If
                         If KaisoFlg = 2 Or KaisoFlg = 4 Then
                             DanRNow = DanRNow + 1
                         End If
-                        If CBool(InStr(1, LCase(LineText), "<para-rule>") > 0) And KaisoFlg = 1 Then
+                        If (InStr(1, LCase(LineText), "<para-rule>") > 0) And KaisoFlg = 1 Then
                             KaisoFlg = 2
-                        ElseIf CBool(InStr(1, LCase(LineText), "<inline-rule>") > 0) And KaisoFlg = 3 Then
+                        ElseIf (InStr(1, LCase(LineText), "<inline-rule>") > 0) And KaisoFlg = 3 Then
                             KaisoFlg = 4
                         End If
                     End If
@@ -193,22 +193,22 @@ Module mdlLoadSave
                         End If
                     Next
                     If Not (LineText = "") And Not (Left(LineText, 1) = "#") Or _
-                           ((Left(LineText, 1) = "#") And CBool(InStr(1, LineText, g_TAISYOGAI) > 0)) Then
+                           ((Left(LineText, 1) = "#") And (InStr(1, LineText, g_TAISYOGAI) > 0)) Then
                         ' The "#" of a kept comment line is dropped so that it parses like any
                         ' other rule. F8_ORGData then holds the line without it.
                         If Left(LineText, 1) = "#" Then
                             LineText = Mid(LineText, 2)
                         End If
-                        If CBool(InStr(1, LCase(LineText), "</para-rule>") > 0) And KaisoFlg = 2 Then
+                        If (InStr(1, LCase(LineText), "</para-rule>") > 0) And KaisoFlg = 2 Then
                             KaisoFlg = 3
-                        ElseIf CBool(InStr(1, LCase(LineText), "</inline-rule>") > 0) And KaisoFlg = 4 Then
+                        ElseIf (InStr(1, LCase(LineText), "</inline-rule>") > 0) And KaisoFlg = 4 Then
                             KaisoFlg = 5
                         End If
                         ' A paragraph rule has the form "[/ctx/] search : [{push/pop list}]
                         ' replacement". The line is split at its first ':' only, so the
                         ' replacement may hold ':' too; F8_ORGData keeps the whole line.
                         ' Lines without ':' are skipped here, and their slot keeps empty fields.
-                        If KaisoFlg = 2 And CBool(InStr(1, LineText, ":") > 0) Then
+                        If KaisoFlg = 2 And (InStr(1, LineText, ":") > 0) Then
 
                             DanRNow = DanRNow + 1
 
@@ -268,7 +268,7 @@ Module mdlLoadSave
 
                             End With
 
-                        ElseIf KaisoFlg = 4 And CBool(InStr(1, LineText, ":") > 0) Then
+                        ElseIf KaisoFlg = 4 And (InStr(1, LineText, ":") > 0) Then
 
                             DanRNow = DanRNow + 1
 
@@ -304,9 +304,9 @@ Module mdlLoadSave
                                 .F8_ORGData = Trim(LineText)
                             End With
                         End If
-                        If CBool(InStr(1, LCase(LineText), "<para-rule>") > 0) And KaisoFlg = 1 Then
+                        If (InStr(1, LCase(LineText), "<para-rule>") > 0) And KaisoFlg = 1 Then
                             KaisoFlg = 2
-                        ElseIf CBool(InStr(1, LCase(LineText), "<inline-rule>") > 0) And KaisoFlg = 3 Then
+                        ElseIf (InStr(1, LCase(LineText), "<inline-rule>") > 0) And KaisoFlg = 3 Then
                             KaisoFlg = 4
                         End If
 
@@ -487,7 +487,7 @@ Module mdlLoadSave
                                 Exit For
                             End If
                         Next
-                        If CBool(InStr(1, LCase(LineText), "<para-rule>") > 0) Or CBool(InStr(1, LCase(LineText), "<inline-rule>") > 0) Then
+                        If (InStr(1, LCase(LineText), "<para-rule>") > 0) Or (InStr(1, LCase(LineText), "<inline-rule>") > 0) Then
                             Exit Do
                         Else
                             Kugiri = Strings.Split(LineText, vbTab)
@@ -597,10 +597,10 @@ Module mdlLoadSave
         Dim I As Integer
         Dim J As Integer
         Dim J2 As Integer
-        Dim LogX As Integer
+        Dim BlockX As Integer
         Dim K As Integer
         Dim S As Integer
-        Dim Denchi() As String
+        Dim PushPopKugiri() As String
         Dim DanNo As Integer
         Dim X As Integer
         Dim KaisoKugiri() As String
@@ -611,7 +611,7 @@ Module mdlLoadSave
         Dim KaiChar As String = ""
         Dim NowDan As Integer
         Dim NowDan2 As Integer
-        Dim Sroate As String
+        Dim NodeName As String
         Dim KaisoRiyou As String
         Dim EndOrStartFlg As String
 
@@ -626,7 +626,7 @@ Module mdlLoadSave
                     Exit For
                 End If
 
-                Sroate = g_XMLData(DanNo).F3_NodeName
+                NodeName = g_XMLData(DanNo).F3_NodeName
                 EndOrStartFlg = g_XMLData(DanNo).F14_EndOrStartTagFlg
 
                 '各々の置換テーブルの行と比較して、階層、開始終了タグ種類の行である場合、適応する
@@ -634,7 +634,7 @@ Module mdlLoadSave
                     DelKaiso = Replace(DelKaiso, "×", "")
                     ' The current context is compared without anything from "(" on, so "sec(x)" is
                     ' matched against rules for "sec".
-                    If CBool(InStr(1, KaisoCurrent, "(") > 0) Then
+                    If (InStr(1, KaisoCurrent, "(") > 0) Then
                         '階層多い項目の場合、押し出し文字を削除
                         DelKaiso = Mid(KaisoCurrent, 1, InStr(1, KaisoCurrent, "(") - 1)
                     Else
@@ -643,8 +643,8 @@ Module mdlLoadSave
                     '階層と開始終了タグが適合する場合
                     If B2xTableData(J).F6_DanORJi = "段" And _
                         (B2xTableData(J).F3_KaisoName = DelKaiso Or B2xTableData(J).F3_KaisoName = "") And _
-                        (EndOrStartFlg = "0" And B2xTableData(J).F2_SentoTag = Sroate Or _
-                        EndOrStartFlg = "1" And LCase(B2xTableData(J).F2_SentoTag) = LCase(Sroate & "_end")) Then
+                        (EndOrStartFlg = "0" And B2xTableData(J).F2_SentoTag = NodeName Or _
+                        EndOrStartFlg = "1" And LCase(B2xTableData(J).F2_SentoTag) = LCase(NodeName & "_end")) Then
                         '前後にブロックがあるかどうかをチェックする
                         If F_XMLMatch(J, I, DelKaiso, 1, B2xTableData) Then
                             '階層がpopContextの場合は、前の階層を現在の階層からPOPし現在の階層を置き換える
@@ -656,11 +656,11 @@ Module mdlLoadSave
                                 KaisoMAx = KaisoMinSAVE
                                 ' The list is lowercased here, so a pushed context name is stored
                                 ' in lower case.
-                                Denchi = Strings.Split(LCase(B2xTableData(J).F7_PushPop), ",")
-                                For K = 0 To UBound(Denchi)
-                                    Denchi(K) = Trim(Denchi(K))
+                                PushPopKugiri = Strings.Split(LCase(B2xTableData(J).F7_PushPop), ",")
+                                For K = 0 To UBound(PushPopKugiri)
+                                    PushPopKugiri(K) = Trim(PushPopKugiri(K))
                                     'popcontextがある場合
-                                    If InStr(1, LCase(Denchi(K)), "popcontext") > 0 Then
+                                    If InStr(1, LCase(PushPopKugiri(K)), "popcontext") > 0 Then
                                         '階層名は、項目にあるためそれを取り出し、さらに階層内専用の段の位置にPOPする
 
                                         KaisoKugiri = Strings.Split(KaisoMin, "(")
@@ -689,18 +689,18 @@ Module mdlLoadSave
                                         If CLng(B2xTableData(J).F4_BlockCount) > 1 Then
                                             ' Every further row of the block gets the same marker,
                                             ' built from the first row's value.
-                                            For LogX = 1 To CInt(B2xTableData(J).F4_BlockCount) - 1
-                                                NowDan2 = g_DanNo(I + LogX)
+                                            For BlockX = 1 To CInt(B2xTableData(J).F4_BlockCount) - 1
+                                                NowDan2 = g_DanNo(I + BlockX)
                                                 g_XMLData(NowDan2).F15_KaisoUsed = KaisoRiyou & "(▲" & KaisoNow & ")"
                                             Next
                                         End If
 
                                         KaisoMAx = Replace(KaisoMAx, "(" & KaisoNow & ")", "")
 
-                                    ElseIf InStr(1, LCase(Denchi(K)), "pushcontext") > 0 Then
+                                    ElseIf InStr(1, LCase(PushPopKugiri(K)), "pushcontext") > 0 Then
                                         '階層名が項目にある場合、現在の階層専用の段にPUSHする
 
-                                        KaiChar = Mid(Denchi(K), InStr(1, Denchi(K), "pushcontext ") + Len("pushcontext "))
+                                        KaiChar = Mid(PushPopKugiri(K), InStr(1, PushPopKugiri(K), "pushcontext ") + Len("pushcontext "))
                                         KaiChar = Trim(KaiChar)
                                         ' Mode 1 adds the name to g_ALLKaisoNAMEList only if it is
                                         ' not there yet.
@@ -713,8 +713,8 @@ Module mdlLoadSave
                                         g_XMLData(NowDan).F15_KaisoUsed = KaisoRiyou & "(▼" & KaisoCurrent & ")"
 
                                         If CLng(B2xTableData(J).F4_BlockCount) > 1 Then
-                                            For LogX = 1 To CInt(B2xTableData(J).F4_BlockCount) - 1
-                                                NowDan2 = g_DanNo(I + LogX)
+                                            For BlockX = 1 To CInt(B2xTableData(J).F4_BlockCount) - 1
+                                                NowDan2 = g_DanNo(I + BlockX)
                                                 g_XMLData(NowDan2).F15_KaisoUsed = KaisoRiyou & "(▼" & KaisoCurrent & ")"
                                             Next
                                         End If
@@ -789,7 +789,7 @@ Module mdlLoadSave
         Dim NowJ2 As Integer
         Dim NowZokusei As String
         Dim EndOrStartFlg As String
-        Dim Denchi() As String
+        Dim ZokuseiKugiri() As String
 
         Try
             '段ごとに段ブロックかどうか確認する
@@ -863,7 +863,7 @@ Module mdlLoadSave
                         ' attribute text appears in the row's F13_ZokuseiNaiyo with tabs read as
                         ' spaces. An end-tag row matches name_end, and name_empty matches either
                         ' kind.
-                        If Zokusei(I) = "" Or (Not Zokusei(I) = "" And CBool(InStr(1, RowText, Zokusei(I)) > 0)) Then
+                        If Zokusei(I) = "" Or (Not Zokusei(I) = "" And (InStr(1, RowText, Zokusei(I)) > 0)) Then
                             BlockFLG = True
                         Else
                             BlockFLG = False
@@ -879,7 +879,7 @@ Module mdlLoadSave
                 ElseIf B2xTableData(TableD).F6_DanORJi = "字" Then
 
                     BlockChar(I + 1) = Strings.Trim(BlockChar(I + 1))
-                    If CBool(InStr(1, BlockChar(I + 1), " ") > 0) Then
+                    If (InStr(1, BlockChar(I + 1), " ") > 0) Then
 
                         BSeto = Mid(BlockChar(I + 1), 1, InStr(1, BlockChar(I + 1), " ") - 1)
                         SetoLength = 0
@@ -902,7 +902,7 @@ Module mdlLoadSave
                         '開始タグの場合は内容があるかチェックする
                         RowText = Naiyo
                         RowText = Strings.Replace(RowText, vbTab, " ")
-                        If Zokusei(I) = "" Or (Not Zokusei(I) = "" And CBool(InStr(1, RowText, Zokusei(I)) > 0)) Then
+                        If Zokusei(I) = "" Or (Not Zokusei(I) = "" And (InStr(1, RowText, Zokusei(I)) > 0)) Then
                             BlockFLG = True
                         Else
                             BlockFLG = False
@@ -987,15 +987,15 @@ Module mdlLoadSave
                         If Not Zokusei(I) = "" Then
                             Naiyo = g_XMLData(NowJ).F13_ZokuseiNaiyo
 
-                            Denchi = Strings.Split(Naiyo, vbTab)
+                            ZokuseiKugiri = Strings.Split(Naiyo, vbTab)
                             g_XMLData(NowJ).F7_Zokusei = ""
-                            For Z = 0 To UBound(Denchi)
-                                If CBool(InStr(1, Zokusei(I), Denchi(Z)) > 0) Then
+                            For Z = 0 To UBound(ZokuseiKugiri)
+                                If (InStr(1, Zokusei(I), ZokuseiKugiri(Z)) > 0) Then
                                     NowZokusei = g_XMLData(NowJ).F7_Zokusei
                                     If NowZokusei = "" Then
-                                        g_XMLData(NowJ).F7_Zokusei = Denchi(Z)
+                                        g_XMLData(NowJ).F7_Zokusei = ZokuseiKugiri(Z)
                                     Else
-                                        g_XMLData(NowJ).F7_Zokusei = NowZokusei & vbTab & Denchi(Z)
+                                        g_XMLData(NowJ).F7_Zokusei = NowZokusei & vbTab & ZokuseiKugiri(Z)
                                     End If
                                 End If
                             Next
@@ -1038,15 +1038,15 @@ Module mdlLoadSave
                         If Not Zokusei(I) = "" Then
                             Naiyo = g_XMLData(NowJ).F13_ZokuseiNaiyo
 
-                            Denchi = Strings.Split(Naiyo, vbTab)
+                            ZokuseiKugiri = Strings.Split(Naiyo, vbTab)
                             g_XMLData(NowJ).F7_Zokusei = ""
-                            For Z = 0 To UBound(Denchi)
-                                If CBool(InStr(1, Zokusei(I), Denchi(Z)) > 0) Then
+                            For Z = 0 To UBound(ZokuseiKugiri)
+                                If (InStr(1, Zokusei(I), ZokuseiKugiri(Z)) > 0) Then
                                     NowZokusei = g_XMLData(NowJ).F7_Zokusei
                                     If NowZokusei = "" Then
-                                        g_XMLData(NowJ).F7_Zokusei = Denchi(Z)
+                                        g_XMLData(NowJ).F7_Zokusei = ZokuseiKugiri(Z)
                                     Else
-                                        g_XMLData(NowJ).F7_Zokusei = NowZokusei & vbTab & Denchi(Z)
+                                        g_XMLData(NowJ).F7_Zokusei = NowZokusei & vbTab & ZokuseiKugiri(Z)
                                     End If
                                 End If
                             Next
@@ -1137,7 +1137,7 @@ Module mdlLoadSave
         Dim I As Integer
         Dim X As Integer
         Dim M As Integer
-        Dim Sroate As String
+        Dim NodeName As String
         Dim NowJ As Integer
         Dim EndOrStartFlg As String
         Dim DanjiFlg As String
@@ -1156,7 +1156,7 @@ Module mdlLoadSave
                 End If
                 NaiyoRow = g_XMLData(M).F6_Naiyo
                 EndOrStartFlg = g_XMLData(M).F14_EndOrStartTagFlg
-                Sroate = g_XMLData(M).F3_NodeName
+                NodeName = g_XMLData(M).F3_NodeName
                 DanjiFlg = g_XMLData(M).F4_DanOrJi
 
                 For X = 0 To UBound(B2xTableData)
@@ -1166,9 +1166,9 @@ Module mdlLoadSave
                     ' node name, or name_end on an end-tag row, or name_empty when F6_Naiyo is "無"
                     ' or "－". F_XMLMatch then checks the whole block.
                     If (B2xTableData(X).F6_DanORJi = "字" And DanjiFlg = "字") And _
-                       ((B2xTableData(X).F2_SentoTag = Sroate) Or _
-                       ((NaiyoRow = "無" Or NaiyoRow = "－") And B2xTableData(X).F2_SentoTag = Sroate & "_empty") Or _
-                       (EndOrStartFlg = "1" And B2xTableData(X).F2_SentoTag = Sroate & "_end")) Then
+                       ((B2xTableData(X).F2_SentoTag = NodeName) Or _
+                       ((NaiyoRow = "無" Or NaiyoRow = "－") And B2xTableData(X).F2_SentoTag = NodeName & "_empty") Or _
+                       (EndOrStartFlg = "1" And B2xTableData(X).F2_SentoTag = NodeName & "_end")) Then
 
                         If F_XMLMatch(X, I, "", 0, B2xTableData) Then
 
@@ -1305,7 +1305,7 @@ Module mdlLoadSave
         ' "0" and the others get "1". A group is rows with the same node name, built search text,
         ' context and replacement. Only colour "0" rows are saved. GRIDFLG 1 works on g_DanNo and
         ' 2 on g_JINo. The "○" rows after a "●" take their first row's colour.
-        Dim BlockText As String = ""
+        Dim NodeText3 As String = ""
         Dim KaisoName As String
         Dim BlockText2 As String
         Dim KaisoName2 As String
@@ -1322,7 +1322,7 @@ Module mdlLoadSave
         Dim BNaiyo As String
         Dim NodeText As String
         Dim NodeText2 As String
-        Dim KUGIRI As String = ""
+        Dim LNaiyo2 As String = ""
         Dim LNaiyo As String = ""
         Dim GYONamas As String = ""
         Try
@@ -1356,7 +1356,7 @@ Module mdlLoadSave
 
                     ' GYONamas records handled XML rows as "(n)". The brackets keep "(1)" from
                     ' matching inside "(11)".
-                    If CBool(InStr(1, GYONamas, "(" & XMLNo & ")") = 0) AndAlso _
+                    If (InStr(1, GYONamas, "(" & XMLNo & ")") = 0) AndAlso _
                        (NodeText = NodeText2) And _
                        Not (BlockText2 = "○") And (KUHAKU = 0 And (Not (RNaiyo = "")) Or KUHAKU = 1 And (RNaiyo = "")) Then
                         GYONamas = GYONamas & "(" & XMLNo & ")"
@@ -1395,28 +1395,28 @@ Module mdlLoadSave
                                 XMLNo2 = g_JINo(V)
                             End If
 
-                            If Not CBool(InStr(1, GYONamas, "(" & XMLNo2 & ")") > 0) Then
+                            If Not (InStr(1, GYONamas, "(" & XMLNo2 & ")") > 0) Then
 
-                                BlockText = g_XMLData(XMLNo2).F3_NodeName
+                                NodeText3 = g_XMLData(XMLNo2).F3_NodeName
                                 BlockText2 = g_XMLData(XMLNo2).F8_Block
                                 RNaiyo2 = g_XMLData(XMLNo2).F9_ReplaceText
 
                                 '同nodenameかつブロックで×でもなく
-                                If (NodeText2 = BlockText) And _
+                                If (NodeText2 = NodeText3) And _
                                    Not (BlockText2 = "○") And _
                                    (KUHAKU = 0 And (Not (RNaiyo = "")) Or KUHAKU = 1 And (RNaiyo = "")) Then
 
                                     ' 段 字
                                     BNaiyo = g_XMLData(XMLNo2).F15_KaisoUsed
                                     If GRIDFLG = 1 Then
-                                        KUGIRI = F_BLDANLineMake(V)
+                                        LNaiyo2 = F_BLDANLineMake(V)
                                     ElseIf GRIDFLG = 2 Then
-                                        KUGIRI = F_BLJILineMake(V)
+                                        LNaiyo2 = F_BLJILineMake(V)
                                     End If
 
                                     ' A row joins the group only if its built search text, context
                                     ' and replacement all equal those of the group's first row.
-                                    If LNaiyo = KUGIRI And KaisoName = BNaiyo And RNaiyo = RNaiyo2 Then
+                                    If LNaiyo = LNaiyo2 And KaisoName = BNaiyo And RNaiyo = RNaiyo2 Then
                                         GYONamas = GYONamas & "(" & XMLNo2 & ")"
                                         g_XMLData(XMLNo2).F16_CellColor = "1"
                                         If BlockText2 = "●" Then
@@ -1564,32 +1564,32 @@ Module mdlLoadSave
         ' preceded by a space; "－", "○" and "" mean none. A flag other than "0" or "1" gives only
         ' ">".
         Dim NowD As Integer
-        Dim Sroate As String
+        Dim NodeName As String
         Dim SZokubun As String
         Dim EndOrStartFlg As String
-        Dim Denchi() As String
+        Dim ZokuseiKugiri() As String
         Dim K As Integer
         Dim DTagText As String = ""
 
         Try
 
             NowD = g_DanNo(SLine)
-            Sroate = g_XMLData(NowD).F3_NodeName
+            NodeName = g_XMLData(NowD).F3_NodeName
             SZokubun = g_XMLData(NowD).F7_Zokusei
             EndOrStartFlg = g_XMLData(NowD).F14_EndOrStartTagFlg
 
             Try
 
                 If EndOrStartFlg = "1" Then
-                    DTagText = "<""" & Sroate & "_end""><M " & Sroate & "_end"
+                    DTagText = "<""" & NodeName & "_end""><M " & NodeName & "_end"
                 ElseIf EndOrStartFlg = "0" Then
-                    DTagText = "<""" & Sroate & """><M " & Sroate
+                    DTagText = "<""" & NodeName & """><M " & NodeName
                 End If
 
                 If Not SZokubun = "－" And Not SZokubun = "" And Not SZokubun = "○" Then
-                    Denchi = Strings.Split(SZokubun, vbTab)
-                    For K = 0 To UBound(Denchi)
-                        DTagText = DTagText & " " & Denchi(K)
+                    ZokuseiKugiri = Strings.Split(SZokubun, vbTab)
+                    For K = 0 To UBound(ZokuseiKugiri)
+                        DTagText = DTagText & " " & ZokuseiKugiri(K)
                     Next
                 End If
 
@@ -1617,9 +1617,9 @@ Module mdlLoadSave
         ' rules as F_KDANLineMake. A non-numeric F14 makes CInt throw, and the result is "".
         Dim NowJ As Integer
         Dim EndOrStartFlg As Integer
-        Dim Sroate As String
+        Dim NodeName As String
         Dim SZokubun As String
-        Dim Denchi() As String
+        Dim ZokuseiKugiri() As String
         Dim K As Integer
 
         Dim JTagText As String
@@ -1631,18 +1631,18 @@ Module mdlLoadSave
             NowJ = g_JINo(SLine)
             EndOrStartFlg = CInt(g_XMLData(NowJ).F14_EndOrStartTagFlg)
             SZokubun = g_XMLData(NowJ).F7_Zokusei
-            Sroate = g_XMLData(NowJ).F3_NodeName
+            NodeName = g_XMLData(NowJ).F3_NodeName
 
             If EndOrStartFlg = 1 Then
-                JTagText = "<M " & Sroate & "_end"
+                JTagText = "<M " & NodeName & "_end"
             ElseIf EndOrStartFlg = 0 Then
-                JTagText = "<M " & Sroate
+                JTagText = "<M " & NodeName
             End If
 
             If Not SZokubun = "－" And Not SZokubun = "" And Not SZokubun = "○" Then
-                Denchi = Strings.Split(SZokubun, vbTab)
-                For K = 0 To UBound(Denchi)
-                    JTagText = JTagText & " " & Denchi(K)
+                ZokuseiKugiri = Strings.Split(SZokubun, vbTab)
+                For K = 0 To UBound(ZokuseiKugiri)
+                    JTagText = JTagText & " " & ZokuseiKugiri(K)
                 Next
             End If
 
@@ -1767,7 +1767,7 @@ Module mdlLoadSave
         Dim JI As String = ""
         Dim I As Integer
         Dim SGyo As Integer = 0
-        Dim JiNo As Integer
+        Dim DanNo As Integer
         Dim Block As String
         Dim KaisoName As String
         Dim Chikan As String
@@ -1776,10 +1776,10 @@ Module mdlLoadSave
 
         Try
             For I = SeleRow To UBound(g_DanNo)
-                JiNo = g_DanNo(I)
-                Block = g_XMLData(JiNo).F8_Block
-                KaisoName = g_XMLData(JiNo).F15_KaisoUsed
-                Chikan = g_XMLData(JiNo).F9_ReplaceText
+                DanNo = g_DanNo(I)
+                Block = g_XMLData(DanNo).F8_Block
+                KaisoName = g_XMLData(DanNo).F15_KaisoUsed
+                Chikan = g_XMLData(DanNo).F9_ReplaceText
 
                 If Block = "○" And Not JI = KaisoName And Not JI = "" And Not Chikan = g_TAISYOGAI Then
 
@@ -1840,7 +1840,7 @@ Module mdlLoadSave
         ' carries on. CFLG 2 appends a report to CheckFile (if given) and returns the position of
         ' the first conflict.
         Dim DB As String = ""
-        Dim JiNo As Integer
+        Dim DanNo2 As Integer
         Dim X As Integer
         Dim I As Integer
         Dim J As Integer
@@ -1879,10 +1879,10 @@ Module mdlLoadSave
                     JFirst = ""
                     DB = F_BLDANLineMake(X)
                     For I = 0 To UBound(g_DanNo)
-                        JiNo = g_DanNo(I)
-                        BLCHARA = g_XMLData(JiNo).F8_Block
-                        BlockNextDX = g_XMLData(JiNo).F15_KaisoUsed
-                        BlockNextD = g_XMLData(JiNo).F9_ReplaceText
+                        DanNo2 = g_DanNo(I)
+                        BLCHARA = g_XMLData(DanNo2).F8_Block
+                        BlockNextDX = g_XMLData(DanNo2).F15_KaisoUsed
+                        BlockNextD = g_XMLData(DanNo2).F9_ReplaceText
 
                         If Not BLCHARA = "○" And Not BlockNextD = g_TAISYOGAI Then
 
@@ -1915,7 +1915,7 @@ Module mdlLoadSave
                                     End If
                                 ElseIf CFLG = 2 Then
                                     DTreeName = g_XMLData(DanNo).F11_TreeText
-                                    DTreeName2 = g_XMLData(JiNo).F11_TreeText
+                                    DTreeName2 = g_XMLData(DanNo2).F11_TreeText
                                     DTreeName = Trim(DTreeName)
                                     DTreeName2 = Trim(DTreeName2)
 
@@ -2146,7 +2146,7 @@ Module mdlLoadSave
         Dim BlockLX As Integer
         Dim NowDanNo As Integer
         Dim A1 As String
-        Dim Qx As String
+        Dim LineText As String
         Dim Qx2 As String
         Dim AX1 As String
         Dim AX2 As String
@@ -2297,22 +2297,22 @@ Module mdlLoadSave
                 For BlockBI = 0 To UnusedMAX
                     HozonIndex = HozonIndex + 1
                     ReDim Preserve HozonDan(HozonIndex)
-                    Qx = g_UnusedDanList(BlockBI).ToString()
+                    LineText = g_UnusedDanList(BlockBI).ToString()
                     ' Unused rules keep their original text in F4_WriteData and get no
                     ' F6_ZetaiPath, so F_DanKaisoSet leaves them unchanged. A line "/ctx/ rest"
                     ' gets F2_KaisoName "/ctx/" and F0_SerchText "rest". Other lines get "×".
-                    Qx = Replace(Qx, vbTab, "")
-                    Qx = Trim(Qx)
-                    HozonDan(HozonIndex).F4_WriteData = Qx
+                    LineText = Replace(LineText, vbTab, "")
+                    LineText = Trim(LineText)
+                    HozonDan(HozonIndex).F4_WriteData = LineText
 
 
-                    If Left(Qx, 1) = "/" Then
-                        HozonDan(HozonIndex).F0_SerchText = Mid(Qx, InStr(2, Qx, "/") + 1)
+                    If Left(LineText, 1) = "/" Then
+                        HozonDan(HozonIndex).F0_SerchText = Mid(LineText, InStr(2, LineText, "/") + 1)
                         HozonDan(HozonIndex).F0_SerchText = Trim(HozonDan(HozonIndex).F0_SerchText)
-                        HozonDan(HozonIndex).F2_KaisoName = Mid(Qx, 1, InStr(2, Qx, "/"))
+                        HozonDan(HozonIndex).F2_KaisoName = Mid(LineText, 1, InStr(2, LineText, "/"))
                         HozonDan(HozonIndex).F2_KaisoName = Trim(HozonDan(HozonIndex).F2_KaisoName)
                     Else
-                        HozonDan(HozonIndex).F0_SerchText = Qx
+                        HozonDan(HozonIndex).F0_SerchText = LineText
                         HozonDan(HozonIndex).F2_KaisoName = "×"
 
                     End If
@@ -2345,7 +2345,7 @@ Module mdlLoadSave
         ' Sets each entry's block count to the number of "¶" pieces in its search text and returns
         ' the largest count in BlockDANMax. It stops at the first entry with empty search text,
         ' and entries after that keep their old count.
-        Dim Denchi() As String
+        Dim Kugiri() As String
         Dim BlockNext As Integer
 
         BlockDANMax = 0
@@ -2356,9 +2356,9 @@ Module mdlLoadSave
                 If HozonDan(BlockNext).F0_SerchText = "" Then
                     Exit For
                 End If
-                Denchi = Strings.Split(HozonDan(BlockNext).F0_SerchText, "¶")
+                Kugiri = Strings.Split(HozonDan(BlockNext).F0_SerchText, "¶")
 
-                HozonDan(BlockNext).F3_BlockCount = CStr(UBound(Denchi) + 1)
+                HozonDan(BlockNext).F3_BlockCount = CStr(UBound(Kugiri) + 1)
                 If BlockDANMax < CInt(HozonDan(BlockNext).F3_BlockCount) Then
                     BlockDANMax = CInt(HozonDan(BlockNext).F3_BlockCount)
                 End If
@@ -2621,7 +2621,7 @@ Module mdlLoadSave
         Dim NowDanNo As Integer
         Dim JiBlockNo As Integer
         Dim A1 As String
-        Dim Qx As String
+        Dim LineText As String
         Dim Qx2 As String
         Dim Ax1 As String
         Dim Ax2 As String
@@ -2747,12 +2747,12 @@ Module mdlLoadSave
             If result = Windows.Forms.DialogResult.Yes Then
                 UnusedMAX = g_UnusedJiList.Count - 1
                 For BlockBI = 0 To UnusedMAX
-                    Qx = g_UnusedJiList(BlockBI).ToString()
-                    Qx = Replace(Qx, vbTab, "")
-                    Qx = Trim(Qx)
+                    LineText = g_UnusedJiList(BlockBI).ToString()
+                    LineText = Replace(LineText, vbTab, "")
+                    LineText = Trim(LineText)
                     ' Entries in g_UnusedJiList come from rule lines that contained ':', so piece
                     ' 1 exists. Everything after the first ':' is the replacement.
-                    KUGIRIBlock = Strings.Split(Qx, ":", 2)
+                    KUGIRIBlock = Strings.Split(LineText, ":", 2)
 
                     HozonX = HozonX + 1
                     ReDim Preserve HozonJI(HozonX)
@@ -2783,20 +2783,20 @@ Module mdlLoadSave
 
         ' The block count of an inline entry is the number of "<M " in its search text, so <M
         ' em>$1<M b> gives 2.
-        Dim Denchi() As String
-        Dim BlockIAX As Integer
+        Dim Kugiri() As String
+        Dim BlockNext As Integer
         BlockJIMax = 0
 
         Try
-            For BlockIAX = 0 To UBound(HozonJI)
-                If HozonJI(BlockIAX).F0_SerchText = "" Then
+            For BlockNext = 0 To UBound(HozonJI)
+                If HozonJI(BlockNext).F0_SerchText = "" Then
                     Exit For
                 End If
-                Denchi = Strings.Split(HozonJI(BlockIAX).F0_SerchText, "<M ")
+                Kugiri = Strings.Split(HozonJI(BlockNext).F0_SerchText, "<M ")
 
-                HozonJI(BlockIAX).F3_BlockCount = UBound(Denchi).ToString()
-                If BlockJIMax < CInt(HozonJI(BlockIAX).F3_BlockCount) Then
-                    BlockJIMax = CInt(HozonJI(BlockIAX).F3_BlockCount)
+                HozonJI(BlockNext).F3_BlockCount = UBound(Kugiri).ToString()
+                If BlockJIMax < CInt(HozonJI(BlockNext).F3_BlockCount) Then
+                    BlockJIMax = CInt(HozonJI(BlockNext).F3_BlockCount)
                 End If
             Next
             Return True
@@ -3681,7 +3681,7 @@ Module mdlLoadSave
         Dim NowYOKaiso3DEL As String
 
         Dim Q1 As Integer
-        Dim Sroate As String
+        Dim ALLNodeName As String
         Dim NodeA2 As String
         Dim NodeA3 As String
         Dim NodeA4 As String
@@ -3700,7 +3700,7 @@ Module mdlLoadSave
             ALLKaiso = g_XMLData(AllSyuryo).F15_KaisoUsed
             ALLTag = g_XMLData(AllSyuryo).F14_EndOrStartTagFlg
             ALLZokusei = g_XMLData(AllSyuryo).F7_Zokusei
-            Sroate = g_XMLData(AllSyuryo).F3_NodeName
+            ALLNodeName = g_XMLData(AllSyuryo).F3_NodeName
             NodeA2 = g_XMLData(AllYORow).F3_NodeName
             NodeA3 = g_XMLData(AllYORow).F14_EndOrStartTagFlg
             NodeA4 = g_XMLData(AllYORow).F7_Zokusei
@@ -3735,7 +3735,7 @@ Module mdlLoadSave
                         End If
 
                     Else
-                        If NowYOTag = Sroate And NowYOSyuryo = ALLTag And _
+                        If NowYOTag = ALLNodeName And NowYOSyuryo = ALLTag And _
                             NowYOZokusei = ALLZokusei And NowKaiso = NowKaiso2R And _
                             NowYOKaiso = BeforeEnd Then
                             A1 = NowRow
@@ -3834,7 +3834,6 @@ Module mdlLoadSave
         ' returns the name followed by the smallest number from 1 that is not yet in
         ' g_ALLKaisoNAMEList: with "p" and "p1" listed, it returns "p2". The name is not added to
         ' the list here.
-        Dim MaruPath As String
         Dim StrLong As String
         Dim SerchBun As String
         Dim I As Integer
@@ -3853,8 +3852,7 @@ Module mdlLoadSave
                     SerchBun = StrLong & I
                 End If
             Loop
-            MaruPath = SerchBun
-            Return MaruPath
+            Return SerchBun
         Catch
             Return ""
         End Try
