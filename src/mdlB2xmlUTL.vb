@@ -212,8 +212,8 @@ Module mdlB2xmlUTL
     '********************************************************************************
     Public Function F_RepTableEnTaio(ByVal repFile As String, ByVal newFile As String) As Boolean
 
-        Dim al As Object
-        al = CreateObject("VBScript.RegExp")
+        Dim objRegExp As Object
+        objRegExp = CreateObject("VBScript.RegExp")
         Dim ptn1 As String = "(^|[^\\])\\u([0-9a-fA-F])"
         ' Only \_ followed by a lowercase letter is converted.
         Dim ptn2 As String = "(^|[^\\])\\_([a-z])"
@@ -228,7 +228,7 @@ Module mdlB2xmlUTL
         Try
             Do While Not strRead Is Nothing
 
-                With al
+                With objRegExp
                     .Global = True
 
                     '2017/02/22すでに\\u1234などの場合置き換わらない
@@ -250,7 +250,7 @@ Module mdlB2xmlUTL
         Finally
             sr.Close()
             sw.Close()
-            al = Nothing
+            objRegExp = Nothing
         End Try
 
         Return True

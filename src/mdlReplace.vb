@@ -31,7 +31,7 @@ Friend Module mdlReplace
         Dim CNt As Integer
         Dim indexNo As Integer
         Dim Kaiso_Used As String
-        Dim intMesage As Integer
+        Dim index2 As Integer
 
         Try
             Dim Block As String
@@ -142,8 +142,8 @@ Friend Module mdlReplace
                     ' "$ATTRVAL[p/id]$ATTRVAL[p/lang]". An entry without "=" gives Mid a negative
                     ' length, which throws and makes the function return False.
                     ZokuseiRetu = Split(Zokusei_Naiyo, vbTab)
-                    For intMesage = 0 To UBound(ZokuseiRetu)
-                        Zokusei = Mid(ZokuseiRetu(intMesage), 1, InStr(1, ZokuseiRetu(intMesage), "=", CompareMethod.Binary) - 1)
+                    For index2 = 0 To UBound(ZokuseiRetu)
+                        Zokusei = Mid(ZokuseiRetu(index2), 1, InStr(1, ZokuseiRetu(index2), "=", CompareMethod.Binary) - 1)
                         RS_Zokusei = RS_Zokusei & "$ATTRVAL[" & NodeName & "/" & Zokusei & "]"
                     Next
                 End If
@@ -184,7 +184,7 @@ Friend Module mdlReplace
         Dim R As Integer
         Dim CNt As Integer
         Dim indexNo As Integer
-        Dim intMesage As Integer
+        Dim index2 As Integer
 
         Try
             Dim Block As String
@@ -251,8 +251,8 @@ Friend Module mdlReplace
                     Dim ZokuseiRetu() As String = Nothing
 
                     ZokuseiRetu = Split(Zokusei_Naiyo, vbTab)
-                    For intMesage = 0 To UBound(ZokuseiRetu)
-                        Zokusei = Mid(ZokuseiRetu(intMesage), 1, InStr(1, ZokuseiRetu(intMesage), "=", CompareMethod.Binary) - 1)
+                    For index2 = 0 To UBound(ZokuseiRetu)
+                        Zokusei = Mid(ZokuseiRetu(index2), 1, InStr(1, ZokuseiRetu(index2), "=", CompareMethod.Binary) - 1)
                         RS_Zokusei = RS_Zokusei & "$ATTRVAL[" & NodeName & "/" & Zokusei & "]"
                     Next
                 End If
@@ -357,7 +357,7 @@ Friend Module mdlReplace
             Dim DataCount As Integer = 0 '個数の算出用
             Dim retu As Integer
             Dim dataSakiCount As Integer
-            Dim FirstLevel As String
+            Dim Kaiso_Used As String
             Dim ZokuseiNaiyou As String
             Dim EndOrStartTagFlg As String
             Dim Zokusei As String
@@ -388,7 +388,7 @@ Friend Module mdlReplace
                         Exit Function
                     End If
                     dataSakiCount = g_DanNo(indexNo + index2)
-                    FirstLevel = g_XMLData(dataSakiCount).F15_KaisoUsed
+                    Kaiso_Used = g_XMLData(dataSakiCount).F15_KaisoUsed
                     ZokuseiNaiyou = g_XMLData(dataSakiCount).F13_ZokuseiNaiyo
                     EndOrStartTagFlg = g_XMLData(dataSakiCount).F14_EndOrStartTagFlg
                     Zokusei = g_XMLData(dataSakiCount).F7_Zokusei
@@ -398,7 +398,7 @@ Friend Module mdlReplace
                         g_XMLData(dataSakiCount).F16_CellColor = "0" '変換後文字列が空ならばセット
                     End If
 
-                    DanWork = FirstLevel
+                    DanWork = Kaiso_Used
                     ' Only the level text before "(" is compared. F_HikakuDataMake cuts pattern
                     ' column 0 the same way, so both sides must keep that format.
                     If InStr(1, DanWork, "(", CompareMethod.Binary) > 0 Then
@@ -547,8 +547,7 @@ Friend Module mdlReplace
                                         g_XMLData(retu).F16_CellColor = "1" 'セルカラー
                                     End If
                                 Else
-                                    Dim Color As String = g_XMLData(retu).F16_CellColor
-                                    g_XMLData(dataSakiCount).F16_CellColor = Color 'セルカラー
+                                    g_XMLData(dataSakiCount).F16_CellColor = g_XMLData(retu).F16_CellColor 'セルカラー
                                 End If
                             End If
                         Next
@@ -647,15 +646,15 @@ Friend Module mdlReplace
             Dim LineAddress As Integer
             Dim Hikaku As String
             Dim NodeName As String
-            Dim FirstLevel As String
+            Dim Kaiso_Used As String
             Dim MotoEndOrStartTagFlg As String
             Dim EndOrStartTagFlg As String
             Dim KaisoHikaku As String
-            Dim MotoOya As String
+            Dim MotoNodeName As String
             Dim ReplaceText As String
 
             MotoLineAddress = g_DanNo(MLine)
-            MotoOya = g_XMLData(MotoLineAddress).F3_NodeName
+            MotoNodeName = g_XMLData(MotoLineAddress).F3_NodeName
             MotoEndOrStartTagFlg = g_XMLData(MotoLineAddress).F14_EndOrStartTagFlg
             KaisoHikaku = g_XMLData(MotoLineAddress).F15_KaisoUsed '段取り順比較用階層
 
@@ -665,15 +664,15 @@ Friend Module mdlReplace
                 LineAddress = g_DanNo(indexNo)
                 NodeName = g_XMLData(LineAddress).F3_NodeName '段取り順比較用出力対象列
                 EndOrStartTagFlg = g_XMLData(LineAddress).F14_EndOrStartTagFlg
-                FirstLevel = g_XMLData(LineAddress).F15_KaisoUsed  '段取り順比較用階層
+                Kaiso_Used = g_XMLData(LineAddress).F15_KaisoUsed  '段取り順比較用階層
                 ReplaceText = g_XMLData(LineAddress).F9_ReplaceText
                 Hikaku = F_BLDANLineMake(indexNo) '段取り順比較用段落名称列
 
                 ' Rows whose replacement differs from MOTMoji, such as "↑" continuation rows when
                 ' MOTMoji is a rule text, are left unchanged.
-                If MotoOya = NodeName And _
+                If MotoNodeName = NodeName And _
                     MotoEndOrStartTagFlg = EndOrStartTagFlg And _
-                    KaisoHikaku = FirstLevel And _
+                    KaisoHikaku = Kaiso_Used And _
                     HikakuMoto = Hikaku And _
                     MOTMoji = ReplaceText Then
                     g_XMLData(LineAddress).F9_ReplaceText = UWAMoji
@@ -760,7 +759,7 @@ Friend Module mdlReplace
         Dim indexNo2 As Integer = 0
         Dim T_WorkText As String = ""
         Dim GyoText As String = ""
-        Dim WorkText_KoMale As String
+        Dim WorkText_Naiyo As String
         Dim WorkText As String
 
         Try
@@ -772,7 +771,7 @@ Friend Module mdlReplace
             Dim Naiyo As String
             Dim Zokusei_Naiyo As String
             Dim Zokusei As String
-            Dim FirstLevel As String
+            Dim Kaiso_Used As String
             Dim NodeName As String
 
             Dim ReplaceText As String
@@ -784,7 +783,7 @@ Friend Module mdlReplace
                     Naiyo = g_XMLData(T_dataSakiCount).F6_Naiyo
                     Zokusei_Naiyo = g_XMLData(T_dataSakiCount).F13_ZokuseiNaiyo
                     Zokusei = g_XMLData(T_dataSakiCount).F7_Zokusei
-                    FirstLevel = g_XMLData(T_dataSakiCount).F15_KaisoUsed
+                    Kaiso_Used = g_XMLData(T_dataSakiCount).F15_KaisoUsed
                     NodeName = g_XMLData(T_dataSakiCount).F3_NodeName
                     ReplaceText = g_XMLData(T_dataSakiCount).F9_ReplaceText
                     EndOrStartTagFlg = g_XMLData(T_dataSakiCount).F14_EndOrStartTagFlg
@@ -793,9 +792,9 @@ Friend Module mdlReplace
                     ' and 3 have content, they get $1 and $2.
                     If Naiyo = "有" Then
                         indexNo2 = indexNo2 + 1
-                        WorkText_KoMale = "$" & indexNo2
+                        WorkText_Naiyo = "$" & indexNo2
                     Else
-                        WorkText_KoMale = ""
+                        WorkText_Naiyo = ""
                     End If
                     ' The attribute field is empty when the row has no attribute content or its
                     ' attribute is "○". Otherwise tabs become spaces so the value stays one
@@ -808,7 +807,7 @@ Friend Module mdlReplace
                     Else
                         WorkText = ""
                     End If
-                    T_WorkText = FirstLevel & vbTab & NodeName & vbTab & WorkText_KoMale & vbTab & WorkText & vbTab & ReplaceText & vbTab & EndOrStartTagFlg
+                    T_WorkText = Kaiso_Used & vbTab & NodeName & vbTab & WorkText_Naiyo & vbTab & WorkText & vbTab & ReplaceText & vbTab & EndOrStartTagFlg
 
                     If indexNo = SelSt Then
                         GyoText = T_WorkText
@@ -822,16 +821,16 @@ Friend Module mdlReplace
                     Naiyo = g_XMLData(T_dataSakiCount).F6_Naiyo
                     Zokusei_Naiyo = g_XMLData(T_dataSakiCount).F13_ZokuseiNaiyo
                     Zokusei = g_XMLData(T_dataSakiCount).F7_Zokusei
-                    FirstLevel = g_XMLData(T_dataSakiCount).F15_KaisoUsed
+                    Kaiso_Used = g_XMLData(T_dataSakiCount).F15_KaisoUsed
                     NodeName = g_XMLData(T_dataSakiCount).F3_NodeName
                     ReplaceText = g_XMLData(T_dataSakiCount).F9_ReplaceText
                     EndOrStartTagFlg = g_XMLData(T_dataSakiCount).F14_EndOrStartTagFlg
 
                     If Naiyo = "有" Then
                         indexNo2 = indexNo2 + 1
-                        WorkText_KoMale = "$" & indexNo2
+                        WorkText_Naiyo = "$" & indexNo2
                     Else
-                        WorkText_KoMale = ""
+                        WorkText_Naiyo = ""
                     End If
                     If Zokusei_Naiyo = "" Then
                         WorkText = ""
@@ -841,7 +840,7 @@ Friend Module mdlReplace
                     Else
                         WorkText = ""
                     End If
-                    T_WorkText = FirstLevel & vbTab & NodeName & vbTab & WorkText_KoMale & vbTab & WorkText & vbTab & ReplaceText & vbTab & EndOrStartTagFlg
+                    T_WorkText = Kaiso_Used & vbTab & NodeName & vbTab & WorkText_Naiyo & vbTab & WorkText & vbTab & ReplaceText & vbTab & EndOrStartTagFlg
 
                     If indexNo = SelSt Then
                         GyoText = T_WorkText
@@ -926,13 +925,13 @@ Friend Module mdlReplace
             Dim LineAddress As Integer
             Dim Hikaku As String
             Dim NodeName As String
-            Dim MotoOya As String
+            Dim MotoNodeName As String
             Dim MotoEndOrStartTagFlg As String
             Dim EndOrStartTagFlg As String
             Dim ReplaceText As String
 
             MotoLineAddress = g_JINo(MLine)
-            MotoOya = g_XMLData(MotoLineAddress).F3_NodeName
+            MotoNodeName = g_XMLData(MotoLineAddress).F3_NodeName
             MotoEndOrStartTagFlg = g_XMLData(MotoLineAddress).F14_EndOrStartTagFlg
 
             HikakuMoto = F_BLJILineMake(MLine) '段取り順比較用字名称列
@@ -944,7 +943,7 @@ Friend Module mdlReplace
                 ReplaceText = g_XMLData(LineAddress).F9_ReplaceText
                 Hikaku = F_BLJILineMake(indexNo) '段取り順比較用字名称列
 
-                If MotoOya = NodeName And _
+                If MotoNodeName = NodeName And _
                     MotoEndOrStartTagFlg = EndOrStartTagFlg And _
                     HikakuMoto = Hikaku And _
                     MOTMoji = ReplaceText Then

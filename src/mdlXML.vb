@@ -674,8 +674,8 @@ Module mdlXML
 
         Dim i_NowJikanEntity As Integer
         Dim i_tt As Integer
-        Dim str_Travel As String
-        Dim i_NowTotaki As Integer
+        Dim str_Indent As String
+        Dim i_Num_1 As Integer
 
         ' This reads the module value g_DanMax, not the DanMax argument. With at most one 段 row no
         ' labels are built.
@@ -686,8 +686,8 @@ Module mdlXML
         Try
 
             'データアレイ分ループ
-            For i_NowTotaki = 0 To DanMax
-                i_NowJikanEntity = g_DanNo(i_NowTotaki)
+            For i_Num_1 = 0 To DanMax
+                i_NowJikanEntity = g_DanNo(i_Num_1)
 
                 i_NowKaiso = CType(g_XMLData(i_NowJikanEntity).F1_Kaiso, Integer)
                 str_NowZeyaku = g_XMLData(i_NowJikanEntity).F2_ZetaiPath
@@ -695,13 +695,13 @@ Module mdlXML
                 str_NowTreeText = g_XMLData(i_NowJikanEntity).F11_TreeText
                 i_NowKoudeSyu = CType(g_XMLData(i_NowJikanEntity).F12_ChildNode, Integer)
 
-                str_Travel = ""
+                str_Indent = ""
                 For i_tt = 1 To i_NowKaiso
-                    str_Travel = str_Travel & "　"
+                    str_Indent = str_Indent & "　"
                 Next
 
-                If DanMax > i_NowTotaki Then
-                    i_JikanCount = g_DanNo(i_NowTotaki + 1)
+                If DanMax > i_Num_1 Then
+                    i_JikanCount = g_DanNo(i_Num_1 + 1)
 
                     i_jikankaiso = CType(g_XMLData(i_JikanCount).F1_Kaiso, Integer)
                     str_JikanZeyaku = g_XMLData(i_JikanCount).F2_ZetaiPath
@@ -713,18 +713,18 @@ Module mdlXML
                         ' "- " marks a row with children when the next 段 row is deeper and is not
                         ' its own closing row (same path and name). Closing rows have F12 set to
                         ' "0" and never get the mark.
-                        g_XMLData(i_NowJikanEntity).F11_TreeText = str_Travel & "- " & str_NowTreeText
+                        g_XMLData(i_NowJikanEntity).F11_TreeText = str_Indent & "- " & str_NowTreeText
                     Else
                         If i_NowKoudeSyu = 1 Then
                             ' An element with children but no deeper 段 row after it holds only 字
                             ' or text content, so it is marked 有.
                             g_XMLData(i_NowJikanEntity).F6_Naiyo = "有"
                         End If
-                        g_XMLData(i_NowJikanEntity).F11_TreeText = str_Travel & "　" & str_NowTreeText
+                        g_XMLData(i_NowJikanEntity).F11_TreeText = str_Indent & "　" & str_NowTreeText
                     End If
                 Else
                     ' The last 段 row has no next row to compare with and gets the plain prefix.
-                    g_XMLData(i_NowJikanEntity).F11_TreeText = str_Travel & "　" & str_NowTreeText
+                    g_XMLData(i_NowJikanEntity).F11_TreeText = str_Indent & "　" & str_NowTreeText
                 End If
 
             Next
