@@ -241,7 +241,7 @@ Public Class frmReplace
         Dim wkStartRow As Integer = 0                 '開始データグリッドビュー行
         Dim wkStartCol As Integer = 0                 '開始データグリッドビュー列
         Dim wkSelectionStart As Integer
-        Dim xxReturnValue As DialogResult
+        Dim ReturnValue As DialogResult
         If g_XMLFileName = "" Then Exit Sub
         Dim DanJiNo As Integer = 0
         Dim XMLNo As Integer = 0
@@ -299,10 +299,10 @@ Public Class frmReplace
                 ' insert it at the caret. Both: Yes loads the replace string, No inserts the right
                 ' text, Cancel does nothing.
                 If wkReplaceText <> "" And wkRightText = "" Then
-                    xxReturnValue = MessageBox.Show("設定済みのデータを読み込みますか？" & vbCrLf &
+                    ReturnValue = MessageBox.Show("設定済みのデータを読み込みますか？" & vbCrLf &
                             "読み込む場合、設定中のデータは削除されます。",
                            g_AppliTitle, MessageBoxButtons.YesNo, MessageBoxIcon.Exclamation)
-                    If xxReturnValue = Windows.Forms.DialogResult.Yes Then
+                    If ReturnValue = Windows.Forms.DialogResult.Yes Then
                         '設定済みのデータを読み込みますか？-[はい]
                         ReplaceTextBox.Text = wkReplaceText
                     End If
@@ -311,16 +311,16 @@ Public Class frmReplace
                     ReplaceTextBox.SelectedText = wkRightText
                     ReplaceTextBox.SelectionStart = wkSelectionStart + Len(wkRightText)
                 Else
-                    xxReturnValue = MessageBox.Show("設定済みのデータを読み込みますか？" & vbCrLf & vbCrLf &
+                    ReturnValue = MessageBox.Show("設定済みのデータを読み込みますか？" & vbCrLf & vbCrLf &
                             "読み込む場合は、「はい」を" & vbCrLf &
                            "内容を追加する場合は、「いいえ」を" & vbCrLf &
                            "取り消す場合は、「キャンセル」を" & vbCrLf &
                            "クリックしてください。",
                           g_AppliTitle, MessageBoxButtons.YesNoCancel, MessageBoxIcon.Exclamation)
-                    If xxReturnValue = Windows.Forms.DialogResult.Yes Then
+                    If ReturnValue = Windows.Forms.DialogResult.Yes Then
                         '設定済みのデータを読み込みますか？-[はい]
                         ReplaceTextBox.Text = wkReplaceText
-                    ElseIf xxReturnValue = Windows.Forms.DialogResult.No Then
+                    ElseIf ReturnValue = Windows.Forms.DialogResult.No Then
                         '設定済みのデータを読み込みますか？-[いいえ]
                         wkSelectionStart = ReplaceTextBox.SelectionStart
                         ReplaceTextBox.SelectedText = wkRightText
@@ -453,7 +453,7 @@ Public Class frmReplace
         Dim wkDTbl As DataTable
         Dim CrntTopRow As Integer
         Dim SetTxtData As String
-        Dim xxReturnValue As DialogResult
+        Dim ReturnValue As DialogResult
         '必須チェック(置換文字列)
         If g_XMLFileName = "" Then Exit Sub
         ' An empty replacement string is never applied.
@@ -629,25 +629,25 @@ Public Class frmReplace
                 ' The answer stays None when the target cell is empty and no prompt is shown.
                 ' F_DanSettei and F_JISettei receive it as given, so None, Yes and No are distinct
                 ' inputs to them.
-                xxReturnValue = DialogResult.None
+                ReturnValue = DialogResult.None
                 ' Both branches ask Yes/No; only the wording differs, depending on whether
                 ' wkStartRow2 equals wkStartCol2.
                 If wkStartRow2 <> wkStartCol2 Then
                     g_frmProgress.Visible = False
                     B2_XMLUTL.frmMain.TopMost = True
                     B2_XMLUTL.frmMain.TopMost = False
-                    xxReturnValue = MessageBox.Show("先頭行の設定済みのタグを上書きしますか？",
+                    ReturnValue = MessageBox.Show("先頭行の設定済みのタグを上書きしますか？",
                                     g_AppliTitle, MessageBoxButtons.YesNo, MessageBoxIcon.Exclamation)
                 Else
                     g_frmProgress.Visible = False
                     B2_XMLUTL.frmMain.TopMost = True
                     B2_XMLUTL.frmMain.TopMost = False
-                    xxReturnValue = MessageBox.Show("設定済みのタグを上書きしますか？",
+                    ReturnValue = MessageBox.Show("設定済みのタグを上書きしますか？",
                                         g_AppliTitle, MessageBoxButtons.YesNo, MessageBoxIcon.Exclamation)
                 End If
 
                 ' Answering No leaves the data unchanged; Finally still restores the forms.
-                If xxReturnValue = Windows.Forms.DialogResult.No Then Exit Sub
+                If ReturnValue = Windows.Forms.DialogResult.No Then Exit Sub
                 g_frmProgress.Visible = True
             End If
 
@@ -663,12 +663,12 @@ Public Class frmReplace
             If g_gblnCancelFlag = True Then Exit Sub
 
             If wkselindex = 1 Then
-                Call F_DanSettei(xxReturnValue, XMLNo, DanJiNo, ReplaceTextBox.Text)
+                Call F_DanSettei(ReturnValue, XMLNo, DanJiNo, ReplaceTextBox.Text)
                 g_frmProgress.F_ViewProgBar("") '9
                 If g_gblnCancelFlag = True Then Exit Sub
                 B2_XMLUTL.frmMain.F_ViewGridDanJi(1, DanJiNo, 5, 1, True, -1) '段
             ElseIf wkselindex = 2 Then
-                Call F_JISettei(xxReturnValue, XMLNo, DanJiNo, ReplaceTextBox.Text)
+                Call F_JISettei(ReturnValue, XMLNo, DanJiNo, ReplaceTextBox.Text)
                 g_frmProgress.F_ViewProgBar("") '9
                 If g_gblnCancelFlag = True Then Exit Sub
                 B2_XMLUTL.frmMain.F_ViewGridDanJi(2, DanJiNo, 5, 1, True, -1) '字

@@ -278,18 +278,18 @@ Module mdlCheck
 		'********************************************************************************
 		Dim Wrow As Integer
 		Dim Mrow As Integer
-		Dim FromR As Integer
+		Dim DanJiMax As Integer
 		Dim ToR As Integer
 		Dim KaishiBlock As String
 
 		Dim DataRow As Integer
 		Dim MDataRow As Integer
 		Dim TukamiBlock As String
-		Dim Info As String
+		Dim Kaiso As String
 		Dim BlockInfo As String
 		Dim MatsubiLine As String
-		Dim VArrtemp() As String
-		Dim StrCode As String
+		Dim Kugiri() As String
+		Dim KaisoM As String
 		Dim i As Integer
 		Dim j As Integer
 		Dim SRow As Integer
@@ -299,15 +299,15 @@ Module mdlCheck
 		Try
 			'段・字対応処理
 			If DanJIMode = 1 = True Then
-				FromR = g_DanMax
+				DanJiMax = g_DanMax
 				ToR = 5
 			ElseIf DanJIMode = 2 = True Then
-				FromR = g_JiMax
+				DanJiMax = g_JiMax
 				ToR = 4
 			End If
 
 			'行数分ループ
-			For Wrow = 0 To FromR
+			For Wrow = 0 To DanJiMax
 				'段・字対応処理
 				If DanJIMode = 1 = True Then
                     DataRow = g_DanNo(Wrow)
@@ -318,7 +318,7 @@ Module mdlCheck
 				'置換文字列をセット
                 TukamiBlock = g_XMLData(DataRow).F9_ReplaceText
 				'階層利用をセット
-                Info = g_XMLData(DataRow).F15_KaisoUsed
+                Kaiso = g_XMLData(DataRow).F15_KaisoUsed
 				'ブロックをセット
                 KaishiBlock = g_XMLData(DataRow).F8_Block
 
@@ -331,7 +331,7 @@ Module mdlCheck
 						BlockInfo = F_BLJILineMake(Wrow)
 					End If
 
-					For Mrow = 0 To FromR
+					For Mrow = 0 To DanJiMax
 						'段・字対応処理
 						If DanJIMode = 1 = True Then
 							MDataRow = g_DanNo(Mrow)
@@ -351,16 +351,16 @@ Module mdlCheck
                                 'ブロック設定あり
                                 If KaishiBlock = "●" Then
                                     '行間ブロック処理用
-                                    VArrtemp = Split(BlockInfo, "¶")
+                                    Kugiri = Split(BlockInfo, "¶")
 
                                     ' For a block start ("●"), the blank row's line is lengthened
                                     ' by as many following rows as the source block has, so that
                                     ' whole blocks are compared. Example: a source line of three
                                     ' parts joined by "¶" gives UBound 2, so rows Mrow+1 and
                                     ' Mrow+2 are appended.
-                                    For i = 1 To UBound(VArrtemp)
+                                    For i = 1 To UBound(Kugiri)
                                         '終了行が最終を超えているか？
-                                        If FromR < Mrow + i Then
+                                        If DanJiMax < Mrow + i Then
                                             Exit For
                                         End If
 
@@ -375,14 +375,14 @@ Module mdlCheck
                                 'ブロック設定あり
                                 If KaishiBlock = "●" Then
                                     '行間ブロック処理用
-                                    VArrtemp = Split(BlockInfo, "<M ")
+                                    Kugiri = Split(BlockInfo, "<M ")
 
                                     ' Here the split is on "<M " and the loop stops at UBound - 1.
                                     ' With three "<M " markers, UBound is 3, and at most two
                                     ' following rows are appended.
-                                    For i = 1 To UBound(VArrtemp) - 1
+                                    For i = 1 To UBound(Kugiri) - 1
                                         '終了行が最終を超えているか？
-                                        If FromR < Mrow + i Then
+                                        If DanJiMax < Mrow + i Then
                                             Exit For
                                         End If
 
@@ -393,11 +393,11 @@ Module mdlCheck
                             End If
 
                             '階層利用をセット
-                            StrCode = g_XMLData(MDataRow).F15_KaisoUsed
+                            KaisoM = g_XMLData(MDataRow).F15_KaisoUsed
 
 
                             'タグ・属性・ブロックが同じ場合
-                            If BlockInfo = MatsubiLine And StrCode = Info = True Then
+                            If BlockInfo = MatsubiLine And KaisoM = Kaiso = True Then
 
                                 g_XMLData(MDataRow).F9_ReplaceText = TukamiBlock
 
@@ -412,9 +412,9 @@ Module mdlCheck
                                     g_XMLData(MDataRow).F8_Block = "●"
 
                                     '行間ブロック処理用
-                                    For j = 1 To FromR
+                                    For j = 1 To DanJiMax
                                         '終了行が最終を超えているか？
-                                        If FromR < Mrow + j Or FromR < Wrow + j Then
+                                        If DanJiMax < Mrow + j Or DanJiMax < Wrow + j Then
                                             Exit For
                                         End If
 
@@ -527,7 +527,7 @@ Module mdlCheck
 	End Function
 
 	''' <summary>
-	''' StrKaiso holds F15_KaisoUsed of the latest block start ("●"), and StrError holds that
+	''' StrKaiso holds F15_KaisoUsed of the latest block start ("●"), and ErrRow holds that
 	''' start's row index. A "○" row whose value differs is reported under the start row, not its
 	''' own. Rows before the first start seen and rows marked g_TAISYOGAI are not compared. Only the
 	''' first mismatch is written to the file.
@@ -546,8 +546,8 @@ Module mdlCheck
 		Dim StrKaiso As String = ""
 		Dim DataRow As Integer
 		Dim StrBlock As String
-		Dim StrHozon As String
-		Dim StrError As Integer = 0
+		Dim ChikanBlock As String
+		Dim ErrRow As Integer = 0
 		Dim Wrow As Integer
 		Dim ErrMessage As String
 		Dim sw As StreamWriter
@@ -564,30 +564,30 @@ Module mdlCheck
 				'階層名をセット
                 Kaiso = g_XMLData(DataRow).F15_KaisoUsed
 				'置換文字列をセット
-                StrHozon = g_XMLData(DataRow).F9_ReplaceText
+                ChikanBlock = g_XMLData(DataRow).F9_ReplaceText
 
 				'ブロック設定がされている
-				If StrBlock = "○" And StrKaiso <> Kaiso And StrKaiso <> "" And StrHozon <> g_TAISYOGAI = True Then
+				If StrBlock = "○" And StrKaiso <> Kaiso And StrKaiso <> "" And ChikanBlock <> g_TAISYOGAI = True Then
                     'エラー内容をファイルに追記する
                     sw = New StreamWriter(CheckFile, True, Encoding.Default)
 
                     ErrMessage = "「置換設定(段)」タブをチェックしました。" & vbCrLf & _
                     "ブロック指定するタグは、同じ階層名である必要があります。" & vbCrLf & _
-                    "エラーは、　" & StrError & "　行目のブロックです。" & vbCrLf & _
+                    "エラーは、　" & ErrRow & "　行目のブロックです。" & vbCrLf & _
                     "階層名が「" & StrKaiso & "」と「" & Kaiso & "」で異なっています。" & vbCrLf & "以上"
 
                     sw.Write(ErrMessage + vbCrLf)
                     sw.Close()
 
                     'エラー行を返す
-                    F_BlockCheck = StrError
+                    F_BlockCheck = ErrRow
                     Exit Function
                 End If
 
                 '開始位置がある
 				If StrBlock = "●" = True Then
 					StrKaiso = Kaiso
-					StrError = Wrow
+					ErrRow = Wrow
 				End If
 			Next
 
@@ -781,8 +781,8 @@ Module mdlCheck
                                         ErrMessage = "「置換設定(段)」タブをチェックしました。" & vbCrLf &
                                         "「タグ」「属性」「階層利用」「ブロック」が同じで「置換文字列」が異なる行があります。" & vbCrLf &
                                         "エラー行は以下の通りです。" & vbCrLf &
-                                        "　" & CInt(Wrow) & "　行目のタグ「" & StrData & "」の置換文字列「" & ChikanBlock & "」" & vbCrLf &
-                                        "　" & CInt(Mrow) & "　行目のタグ「" & StrData1 & "」の置換文字列「" & ChikanBlockM & "」" & vbCrLf & "以上"
+                                        "　" & Wrow & "　行目のタグ「" & StrData & "」の置換文字列「" & ChikanBlock & "」" & vbCrLf &
+                                        "　" & Mrow & "　行目のタグ「" & StrData1 & "」の置換文字列「" & ChikanBlockM & "」" & vbCrLf & "以上"
 
                                         sw.Write(ErrMessage + vbCrLf)
                                         sw.Close()
@@ -906,8 +906,8 @@ Module mdlCheck
                                         ErrMessage = "「置換設定(字)」タブをチェックしました。" & vbCrLf &
                                         "「タグ」「属性」「ブロック」が同じで「置換文字列」が異なる行があります。" & vbCrLf &
                                         "エラー行は以下の通りです。" & vbCrLf &
-                                        "　" & CInt(Wrow) & "　行目のタグ「" & StrData & "」の置換文字列「" & ChikanBlock & "」" & vbCrLf &
-                                        "　" & CInt(Mrow) & "　行目のタグ「" & StrData1 & "」の置換文字列「" & ChikanBlockM & "」" & vbCrLf & "以上"
+                                        "　" & Wrow & "　行目のタグ「" & StrData & "」の置換文字列「" & ChikanBlock & "」" & vbCrLf &
+                                        "　" & Mrow & "　行目のタグ「" & StrData1 & "」の置換文字列「" & ChikanBlockM & "」" & vbCrLf & "以上"
 
                                         sw.Write(ErrMessage + vbCrLf)
                                         sw.Close()
