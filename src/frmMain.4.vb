@@ -60,7 +60,7 @@ Partial Public Class frmMain
             Next intKa
             ArrayNAME.Clear()
 
-            BaseDGV.DataSource = CType(g_XMLBaseDataSet.Tables(g_DataTableName(0)), DataTable)
+            BaseDGV.DataSource = g_XMLBaseDataSet.Tables(g_DataTableName(0))
             ' This needs at least one row; otherwise the exception is caught and False is
             ' returned.
             BaseDGV.CurrentCell = BaseDGV(0, 0)
@@ -253,22 +253,22 @@ Partial Public Class frmMain
                     End If
                     Exit Do
                 Else
-                    Dim Davec As String
+                    Dim DanJiText As String
                     If TabControl.SelectedIndex = 1 Then
-                        Davec = "段"
+                        DanJiText = "段"
                     Else
-                        Davec = "字"
+                        DanJiText = "字"
                     End If
                     If StartSelectRow > 0 Then
                         Dim MesParts As DialogResult
-                        MesParts = MessageBox.Show("「置換設定(" & Davec & ")」にチェック箇所はありませんでした。" & vbCrLf & "もう一度、先頭行からチェックしますか？", g_AppliTitle, MessageBoxButtons.YesNo, MessageBoxIcon.Information)
+                        MesParts = MessageBox.Show("「置換設定(" & DanJiText & ")」にチェック箇所はありませんでした。" & vbCrLf & "もう一度、先頭行からチェックしますか？", g_AppliTitle, MessageBoxButtons.YesNo, MessageBoxIcon.Information)
                         ' The GoTo jumps to the label just before Loop, so the Do loop runs again
                         ' with StartSelectRow at -1, which makes the next check start from the
                         ' first row. This is the only path that repeats; every other branch leaves
                         ' through Exit Do.
                         If MesParts = Windows.Forms.DialogResult.Yes Then StartSelectRow = -1 : GoTo STARTCHECK
                     Else
-                        MessageBox.Show("「置換設定(" & Davec & ")」にチェック箇所はありませんでした。", g_AppliTitle, MessageBoxButtons.OK, MessageBoxIcon.Information)
+                        MessageBox.Show("「置換設定(" & DanJiText & ")」にチェック箇所はありませんでした。", g_AppliTitle, MessageBoxButtons.OK, MessageBoxIcon.Information)
                         Exit Do
                     End If
                     Exit Do

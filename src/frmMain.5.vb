@@ -318,8 +318,8 @@ Partial Public Class frmMain
         Dim KaisoViewFlg As String
         Dim EndOrStartTagFlg As String
         Dim EndTag As String
-        Dim JiID As Integer
-        Dim NaiyoTmp As String
+        Dim GridRowNo As Integer
+        Dim ZokuseiTmp As String
         Dim chgColor As Color
         Dim DanJiNo As Integer
 
@@ -332,7 +332,7 @@ Partial Public Class frmMain
                 MyGrid = JiDGV
             End If
 
-            JiID = -1
+            GridRowNo = -1
             With MyGrid
                 ' MaxNo = 0 always leaves an empty grid, even when an in-place refresh was asked
                 ' for.
@@ -361,9 +361,9 @@ Partial Public Class frmMain
                     ' end tags whose F5_EndTag is "必須". Other entries are skipped and take no row
                     ' number.
                     If (KaisoViewFlg = "1" And EndOrStartTagFlg = "0") Or (KaisoViewFlg = "1" And EndOrStartTagFlg = "1" And EndTag = "必須") Then
-                        ' JiID counts only the rows made, and it indexes both the DataTable rows
+                        ' GridRowNo counts only the rows made, and it indexes both the DataTable rows
                         ' and the grid rows. The two must stay one-to-one and in the same order.
-                        JiID += 1
+                        GridRowNo += 1
                         If SAIICH = 0 Then
                             MyDR = MyDT.NewRow
                             '段又は字の一連番号
@@ -371,20 +371,20 @@ Partial Public Class frmMain
                             '段又は字のXMLでの一連番号
                             MyDR.Item("XMLNo") = XInx
                         Else
-                            MyDR = MyDT.Rows(JiID)
+                            MyDR = MyDT.Rows(GridRowNo)
                         End If
 
 
                         '属性
-                        NaiyoTmp = g_XMLData(XInx).F7_Zokusei
+                        ZokuseiTmp = g_XMLData(XInx).F7_Zokusei
                         ' Tabs are replaced before the empty test, so attribute text made only of
                         ' tabs does not count as empty.
-                        NaiyoTmp = Replace(NaiyoTmp, vbTab, " ")
+                        ZokuseiTmp = Replace(ZokuseiTmp, vbTab, " ")
 
                         ' An entry with no attribute text but with attribute content is marked "○"
                         ' instead of being left blank.
-                        If NaiyoTmp = "" And g_XMLData(XInx).F13_ZokuseiNaiyo <> "" Then
-                            NaiyoTmp = "○"
+                        If ZokuseiTmp = "" And g_XMLData(XInx).F13_ZokuseiNaiyo <> "" Then
+                            ZokuseiTmp = "○"
                         End If
 
                         If DanJiMode = 1 Then
@@ -392,7 +392,7 @@ Partial Public Class frmMain
                         End If
 
                         '属性
-                        MyDR.Item("属性") = NaiyoTmp
+                        MyDR.Item("属性") = ZokuseiTmp
                         'ブロック
                         MyDR.Item("ブロック") = g_XMLData(XInx).F8_Block
 
@@ -430,9 +430,9 @@ Partial Public Class frmMain
 
                         If DanJiMode = 1 Then
                             'レビュー(0706)
-                            .Rows(JiID).Cells(5).Style.BackColor = chgColor
+                            .Rows(GridRowNo).Cells(5).Style.BackColor = chgColor
                         Else
-                            .Rows(JiID).Cells(4).Style.BackColor = chgColor
+                            .Rows(GridRowNo).Cells(4).Style.BackColor = chgColor
                         End If
 
                     End If
@@ -479,7 +479,7 @@ Partial Public Class frmMain
         Dim XInx As Integer
         Dim XNo As Integer
         Dim SInx As Integer
-        Dim DanBaseLast As String
+        Dim EndOrStartTagFlg As String
         Dim TreeText As String
         Dim SelectRowNo As Integer
         Dim SCROLLICHIPOINT As Integer
@@ -585,10 +585,10 @@ Partial Public Class frmMain
                         Else
                             '終了のノード名を取得
                             For XNo = XInx + 1 To UBound(g_XMLData)
-                                DanBaseLast = g_XMLData(XNo).F14_EndOrStartTagFlg
+                                EndOrStartTagFlg = g_XMLData(XNo).F14_EndOrStartTagFlg
                                 XNodeText = g_XMLData(XNo).F3_NodeName
                                 XZenkaisoText = g_XMLData(XNo).F1_Kaiso
-                                If DanBaseLast = "1" And XNodeText = NodeTextTmp And XZenkaisoText = ZenkaisoText Then
+                                If EndOrStartTagFlg = "1" And XNodeText = NodeTextTmp And XZenkaisoText = ZenkaisoText Then
                                     Exit For
                                 Else
                                     NaiyoTmp = g_XMLData(XNo).F18_NaiyoSyosai
@@ -647,7 +647,7 @@ Partial Public Class frmMain
         Dim XInx As Integer
         Dim XNo As Integer
         Dim SInx As Integer
-        Dim DanBaseLast As String
+        Dim EndOrStartTagFlg As String
         Dim MyDR As DataRow
         Dim MyDT As DataTable
         Dim NodeTextTmp As String
@@ -701,10 +701,10 @@ Partial Public Class frmMain
 
                             '終了のノード名を取得
                             For XNo = XInx + 1 To UBound(g_XMLData)
-                                DanBaseLast = g_XMLData(XNo).F14_EndOrStartTagFlg
+                                EndOrStartTagFlg = g_XMLData(XNo).F14_EndOrStartTagFlg
                                 XNodeText = g_XMLData(XNo).F3_NodeName
                                 XZenkaisoText = g_XMLData(XNo).F1_Kaiso
-                                If DanBaseLast = "1" And XNodeText = NodeTextTmp And XZenkaisoText = ZenkaisoText Then
+                                If EndOrStartTagFlg = "1" And XNodeText = NodeTextTmp And XZenkaisoText = ZenkaisoText Then
                                     Exit For
                                 Else
                                     NaiyoTmp = g_XMLData(XNo).F18_NaiyoSyosai

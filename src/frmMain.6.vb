@@ -12,7 +12,7 @@ Partial Public Class frmMain
 
         Dim drKaisoMotoRow, drRow As DataRow
 
-        Dim wStrSQL, wKaisoMotoTag, wUsedDataMoto, wKaisoName, wTagKaisoName, wTagData As String
+        Dim wStrKaiso, wKaisoMotoTag, wUsedDataMoto, wKaisoName, wTagKaisoName, wTagData As String
 
         Dim wKaisoMotoRowNo, wSelectIndexMoto, wRowNo, wIndex, wDanjiNo As Integer
 
@@ -136,16 +136,16 @@ Partial Public Class frmMain
                 wKaisoMotoTag = g_XMLData(wDanjiNo).F15_KaisoUsed
                 wTagKaisoName = g_XMLData(wDanjiNo).F17_KaisoName
 
-                wStrSQL = .Item(3, wKaisoMotoRowNo).Value.ToString
+                wStrKaiso = .Item(3, wKaisoMotoRowNo).Value.ToString
 
                 ' A hierarchy name, together with a start or cancel mark in column 3 or a name
                 ' containing the F15 value, means the click undoes the existing setting through
                 ' F_KAISOMODOSU instead of adding one.
                 If wTagKaisoName <> "" And _
-                   (Strings.Left(wStrSQL, 2) = "×(" Or _
-                    Strings.Left(wStrSQL, 2) = "○(" Or _
-                    wStrSQL = "×" Or _
-                    wStrSQL = "○" Or _
+                   (Strings.Left(wStrKaiso, 2) = "×(" Or _
+                    Strings.Left(wStrKaiso, 2) = "○(" Or _
+                    wStrKaiso = "×" Or _
+                    wStrKaiso = "○" Or _
                     InStr(1, wTagKaisoName, wKaisoMotoTag) > 0) Then
 
                     wMinTopRow = 0
@@ -172,7 +172,7 @@ Partial Public Class frmMain
                 ' In end mode, a cell already starting with "○" is the pending start itself, so
                 ' the start and end would coincide.
                 If wKaisoName = "" And _
-                   Strings.Left(wStrSQL, 1) = "○" Then
+                   Strings.Left(wStrKaiso, 1) = "○" Then
                     wMsg = "階層利用の開始と終了を同じ位置に設定できません。"
 
                     MessageBox.Show(wMsg, _
@@ -380,15 +380,15 @@ Partial Public Class frmMain
                 ' Start mode only marks this row: any "×" is dropped and "○" is prefixed, e.g.
                 ' "×(a)" becomes "○(a)", in both the grid and g_XMLData.
                 If wKaisoName = "○" Then
-                    wStrSQL = .Item(3, wKaisoMotoRowNo).Value.ToString
+                    wStrKaiso = .Item(3, wKaisoMotoRowNo).Value.ToString
 
-                    wStrSQL = Replace(wStrSQL, "×", "")
-                    .Item(3, wKaisoMotoRowNo).Value = ("○" & wStrSQL)
+                    wStrKaiso = Replace(wStrKaiso, "×", "")
+                    .Item(3, wKaisoMotoRowNo).Value = ("○" & wStrKaiso)
 
                     drRow = dtToTagName.Rows(wKaisoMotoRowNo)
 
                     wDanjiNo = CInt(drRow("XMLNo"))
-                    g_XMLData(wDanjiNo).F15_KaisoUsed = "○" & wStrSQL
+                    g_XMLData(wDanjiNo).F15_KaisoUsed = "○" & wStrKaiso
 
                 ElseIf F_POPSet(wDanjiNo, wRow) = True Then
                     F_RefreshColorBetween(dtToTagName.Rows(wDanjiNo)("DanJiNo"), dtToTagName.Rows(wRow)("DanJiNo"), 1, 0)

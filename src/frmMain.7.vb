@@ -14,14 +14,14 @@ Partial Public Class frmMain
         If g_DanMax = 0 Then
             Exit Sub
         End If
-        Dim newKaiso As String
+        Dim newEndOrStartFlg As String
         Dim newKaisoN As String
         Dim newKaisoName As String
         Dim newReplaceText As String
 
         Try
             Dim newStartCnt As Integer, newEndCnt As Integer
-            Dim tmpEndCnt As Integer, tmpNo As Integer, tmpEndRc As Integer
+            Dim tmpStartCol As Integer, tmpNo As Integer, tmpEndCol As Integer
             Dim Dr As DataRow
             Dim newTBL As DataTable
             Dim i As Integer, J As Integer
@@ -30,10 +30,10 @@ Partial Public Class frmMain
             newTBL = g_XMLBaseDataSet.Tables(g_DataTableName(1))
             With Me.DanDGV
                 '選択行取得
-                Call F_GetSelectDataGridRowCol(1, newStartCnt, newEndCnt, tmpEndCnt, tmpEndRc)
+                Call F_GetSelectDataGridRowCol(1, newStartCnt, newEndCnt, tmpStartCol, tmpEndCol)
                 ' Only a selection lying wholly in column 3 is handled. A start cell that is
                 ' already "×" has nothing to switch off.
-                If tmpEndCnt <> 3 Or tmpEndRc <> 3 Then Exit Sub
+                If tmpStartCol <> 3 Or tmpEndCol <> 3 Then Exit Sub
                 If .Item(3, newStartCnt).Value.ToString = ChrW(215) Then Exit Sub
 
                 '----------
@@ -73,7 +73,7 @@ Partial Public Class frmMain
                 Dim newKaisoU As String
                 taGName = g_XMLData(xNo).F3_NodeName
                 newKaisoName = g_XMLData(xNo).F7_Zokusei
-                newKaiso = g_XMLData(xNo).F14_EndOrStartTagFlg
+                newEndOrStartFlg = g_XMLData(xNo).F14_EndOrStartTagFlg
                 newReplaceText = g_XMLData(xNo).F9_ReplaceText
                 '更新前
                 newKaisoU = g_XMLData(xNo).F15_KaisoUsed  '階層利用
@@ -91,7 +91,7 @@ Partial Public Class frmMain
                     Dim xNo2 As Integer
                     Dim tagName2 As String
                     Dim newKaisoName2 As String
-                    Dim newKaiso2 As String
+                    Dim newEndOrStartFlg2 As String
                     Dim newKaisoU2 As String
                     Dim newKaisoN2 As String
                     Dim block2 As String
@@ -99,11 +99,11 @@ Partial Public Class frmMain
                         xNo2 = g_DanNo(ichi)
                         tagName2 = g_XMLData(xNo2).F3_NodeName 'タグ名
                         newKaisoName2 = g_XMLData(xNo2).F7_Zokusei '属性
-                        newKaiso2 = g_XMLData(xNo2).F14_EndOrStartTagFlg  '開始終了フラグ
+                        newEndOrStartFlg2 = g_XMLData(xNo2).F14_EndOrStartTagFlg  '開始終了フラグ
                         block2 = g_XMLData(xNo2).F8_Block
                         newKaisoU2 = g_XMLData(xNo2).F15_KaisoUsed  '階層利用
                         newKaisoN2 = g_XMLData(xNo2).F9_ReplaceText '置き換え文字
-                        If tagName2 = taGName And newKaisoName2 = newKaisoName And newKaiso2 = newKaiso And block2 = "－" Then
+                        If tagName2 = taGName And newKaisoName2 = newKaisoName And newEndOrStartFlg2 = newEndOrStartFlg And block2 = "－" Then
                             If newKaisoU2 <> newKaisoN And newKaisoU2 = ChrW(215) Then
                                 MessageBox.Show("階層の利用終了" & Chr(34) & ChrW(9650) & Chr(34) & "が含まれている行で、階層利用を解除した場合に" & Chr(13) & Chr(10) & _
                                 "他の行にマッチする行があるため、階層の利用を解除できません。", g_AppliTitle, _
@@ -125,7 +125,7 @@ Partial Public Class frmMain
                     Dim xNo2 As Integer
                     Dim tagName2 As String
                     Dim newKaisoName2 As String
-                    Dim newKaiso2 As String
+                    Dim newEndOrStartFlg2 As String
                     Dim newKaisoU2 As String
                     Dim newKaisoN2 As String
                     Dim block2 As String
@@ -134,11 +134,11 @@ Partial Public Class frmMain
                             xNo2 = g_DanNo(ichi)
                             tagName2 = g_XMLData(xNo2).F3_NodeName 'タグ名
                             newKaisoName2 = g_XMLData(xNo2).F7_Zokusei '属性
-                            newKaiso2 = g_XMLData(xNo2).F14_EndOrStartTagFlg  '開始終了フラグ
+                            newEndOrStartFlg2 = g_XMLData(xNo2).F14_EndOrStartTagFlg  '開始終了フラグ
                             block2 = g_XMLData(xNo2).F8_Block
                             newKaisoU2 = g_XMLData(xNo2).F15_KaisoUsed  '階層利用
                             newKaisoN2 = g_XMLData(xNo2).F9_ReplaceText '置き換え文字
-                            If tagName2 = taGName And newKaisoName2 = newKaisoName And newKaiso2 = newKaiso And block2 = "－" Then
+                            If tagName2 = taGName And newKaisoName2 = newKaisoName And newEndOrStartFlg2 = newEndOrStartFlg And block2 = "－" Then
                                 If Strings.Left(newKaisoU2, 1) = ChrW(215) And (InStr(1, newKaisoU2, "(" & ChrW(9650)) > 0 Or InStr(1, newKaisoU2, "(" & ChrW(9660)) > 0) Then
                                     If newKaisoU2 <> newKaisoU And newKaisoN2 <> newReplaceText Then
                                         MessageBox.Show("この行は、階層の利用開始" & Chr(34) & ChrW(9660) & Chr(34) & "もしくは、利用終了" & Chr(34) & ChrW(9650) & Chr(34) & "が含まれている行と" & Chr(13) & Chr(10) & _
@@ -163,7 +163,7 @@ Partial Public Class frmMain
                 xNo = Dr("XMLNo")
                 Dim newKaisoU1 As String
                 newKaisoU1 = g_XMLData(xNo).F15_KaisoUsed '階層利用
-                If tmpEndCnt = tmpEndRc And newStartCnt = newEndCnt Then
+                If tmpStartCol = tmpEndCol And newStartCnt = newEndCnt Then
                     '----------
                     Select Case .Item(3, newStartCnt).Value.ToString
                     '----------
@@ -241,7 +241,7 @@ Partial Public Class frmMain
                                         Dr = newTBL.Rows(newEndCnt)
                                         Call F_KaisoSameTag(xNo, Dr("DanJiNo"), ChrW(215), ChrW(215), 1)
                                     End If
-                                    Call F_ViewGridDanJi(1, newStartCnt, tmpEndCnt, 1, False, -1)
+                                    Call F_ViewGridDanJi(1, newStartCnt, tmpStartCol, 1, False, -1)
                                     UsedButton.Text = g_PUSHName
                                     Exit Sub
                                 ElseIf ANS <> System.Windows.Forms.DialogResult.No Then
@@ -415,7 +415,7 @@ Partial Public Class frmMain
                 Call F_Anaume(1)
                 Call F_RefreshColorBetween(newTBL.Rows(newStartCnt)("DanJiNo"), newTBL.Rows(newEndCnt)("DanJiNo"), 1, 0)
                 '表示
-                Call F_ViewGridDanJi(1, newStartCnt, tmpEndCnt, 1, False, -1)
+                Call F_ViewGridDanJi(1, newStartCnt, tmpStartCol, 1, False, -1)
             End With
             ' Reached only when nothing above threw. An exception is reported by the Catch below,
             ' which shows the changes already written and leaves the button text as it was.

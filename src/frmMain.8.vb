@@ -15,7 +15,7 @@ Partial Public Class frmMain
         Dim l_CurStaKaisoName As String
         Dim l_DanData() As String
         Dim l_KaisoData() As String
-        Dim OTTO As Integer
+        Dim l_RowNo As Integer
         Dim l_KaishiDanJiNo As Integer
         Dim l_SyuryoDanJiNo As Integer
         Dim l_DanJiNo As Integer
@@ -56,8 +56,8 @@ Partial Public Class frmMain
                 l_SyuryoDanJiNo = CInt(.Item("DanJiNo"))
             End With
             '段を変化させる
-            For OTTO = KAISHI To SYURYO
-                With g_XMLBaseDataSet.Tables(g_DataTableName(1)).Rows(OTTO)
+            For l_RowNo = KAISHI To SYURYO
+                With g_XMLBaseDataSet.Tables(g_DataTableName(1)).Rows(l_RowNo)
                     l_XMLNo = CInt(.Item("XMLNo"))
                     l_DanJiNo = CInt(.Item("DanJiNo"))
                 End With
@@ -82,7 +82,7 @@ Partial Public Class frmMain
                     ' Rows after the start keep only the part from their first "(" on. A leading
                     ' "×" is dropped, and a value with neither is emptied. For example, "AB(▼X)"
                     ' becomes "(▼X)".
-                    If OTTO <> KAISHI Then
+                    If l_RowNo <> KAISHI Then
                         If Microsoft.VisualBasic.Left(l_WorkKaisoData, 1) = "×" Then
                             l_WorkKaisoData = Mid(l_WorkKaisoData, 2)
                         ElseIf InStr(1, l_WorkKaisoData, "(") > 0 Then
@@ -94,9 +94,9 @@ Partial Public Class frmMain
 
                     ' With path P and a cleared value, the start row ends as "×(▼P)", middle rows
                     ' as "P", and the end row as "P(▲P)".
-                    If OTTO = KAISHI Then
+                    If l_RowNo = KAISHI Then
                         l_WorkKaisoData = l_WorkKaisoData & "(▼" & l_MaruPath & ")"
-                    ElseIf OTTO = SYURYO Then
+                    ElseIf l_RowNo = SYURYO Then
                         l_WorkKaisoData = l_MaruPath & "(▲" & l_MaruPath & ")" & l_WorkKaisoData
                     Else
                         l_WorkKaisoData = l_MaruPath & l_WorkKaisoData
@@ -105,7 +105,7 @@ Partial Public Class frmMain
 
                     ' The start row keeps its F17_KaisoName. Every later row appends "(P)" and
                     ' pushes P once more.
-                    If OTTO <> KAISHI Then
+                    If l_RowNo <> KAISHI Then
                         g_XMLData(l_XMLNo).F17_KaisoName = l_BasStatus & "(" & l_MaruPath & ")"
 
                         '引用元の階層を追加
@@ -117,13 +117,13 @@ Partial Public Class frmMain
                     If l_XMLStatus = "●" Then
                         '段は●(Dan1)、●(Dan1、Dan2)、●(Dan1、Dan2、Dan3)などで入っている
                         '段だけ考えればよい
-                        For DanMax As Integer = l_DanJiNo + 1 To g_DanMax
+                        For DanInx As Integer = l_DanJiNo + 1 To g_DanMax
                             Dim DanXmlNo As Integer
                             Dim DankaisoData As String
                             Dim DankaisoName As String
                             Dim DanStatus As String
 
-                            DanXmlNo = g_DanNo(DanMax)
+                            DanXmlNo = g_DanNo(DanInx)
                             DanStatus = g_XMLData(DanXmlNo).F8_Block
                             DankaisoData = g_XMLData(l_XMLNo).F15_KaisoUsed
                             DankaisoName = g_XMLData(l_XMLNo).F17_KaisoName
