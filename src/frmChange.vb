@@ -299,20 +299,20 @@ Public Class frmChange
         Dim FilterUsed As Boolean
         Dim FilterName As String
         Dim HaniSitei As String
-        Dim PmHaniFilePath As String
+        Dim PmLogFilePath As String
         Dim ErrMessage As String
         Dim MypmErrMessage As String
-        Dim MypmB2xFileName As Long
-        Dim MypmHaniFilePath As String
+        Dim MypmErrCount As Long
+        Dim MypmFilterFilePath As String
         Dim HenkanNo As Integer
         Dim MozirestuNo As Integer
-        Dim MitudaTempPath As String
+        Dim OutTempPath As String
         Dim RSaveFormatName As String
         Dim RSaveKind As Integer
         Dim msgKekka As DialogResult
         ' The temp folder path is concatenated directly with the file name, so
         ' g_B2xmlUTLTempFolder must already end with a path separator.
-        PmHaniFilePath = PmB2XMLPath & "Henkan.log"
+        PmLogFilePath = PmB2XMLPath & "Henkan.log"
         ErrMessage = ""
         ' HenkanNo is 1 for the forward conversion and 2 for the reverse one. F_ErrCheckDoButton
         ' uses the same values to choose its messages.
@@ -377,8 +377,8 @@ Public Class frmChange
                 ' The existing save file is copied to the temp folder, deleted, then copied back.
                 ' The delete is the writability test. The copy back means the engine still finds
                 ' the old contents when the input and save paths name the same file.
-                MitudaTempPath = PmB2XMLPath & F_GetFileName(OutFileName)
-                F_CopyFile(OutFileName, MitudaTempPath, True)
+                OutTempPath = PmB2XMLPath & F_GetFileName(OutFileName)
+                F_CopyFile(OutFileName, OutTempPath, True)
 
                 '保存ファイルを一度削除する
                 If F_DeleteFile(OutFileName, True) = False Then
@@ -387,7 +387,7 @@ Public Class frmChange
                     Exit Sub
                 Else
                     '覚えておいた入力ファイルを保存ファイルとしてコピーする
-                    F_CopyFile(MitudaTempPath, OutFileName, True)
+                    F_CopyFile(OutTempPath, OutFileName, True)
                 End If
             Else
                 '保存ファイル作成
@@ -404,8 +404,8 @@ Public Class frmChange
 
             '範囲指定指定パラメータの設定
             MypmErrMessage = ""
-            MypmHaniFilePath = PmB2XMLPath & "B2xmlFilter.pl"
-            MypmB2xFileName = 0
+            MypmFilterFilePath = PmB2XMLPath & "B2xmlFilter.pl"
+            MypmErrCount = 0
             HaniSitei = ""
 
             'フィルターチェック
@@ -428,20 +428,20 @@ Public Class frmChange
                         FilterName2 = ""
                     End If
 
-                    ' MypmHaniFilePath, MypmB2xFileName and HaniSitei are reset just above, so
+                    ' MypmFilterFilePath, MypmErrCount and HaniSitei are reset just above, so
                     ' each run hands F_MakeFilter and the engine fresh values.
-                    If F_MakeFilter(FilterName, MypmHaniFilePath, MypmB2xFileName, HaniSitei, False, False) = False Then
+                    If F_MakeFilter(FilterName, MypmFilterFilePath, MypmErrCount, HaniSitei, False, False) = False Then
                         ErrMessage = "フィルターの作成に失敗しました。"
                         MessageBox.Show(ErrMessage, g_AppliTitle, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                         Exit Sub
                     End If
 
                     '作成したフィルターを処理に使用する
-                    FilterName = MypmHaniFilePath
+                    FilterName = MypmFilterFilePath
 
                     '作成したフィルターのコピーを作成
                     If FilterName2 <> "" Then
-                        F_CopyFile(MypmHaniFilePath, FilterName2, True)
+                        F_CopyFile(MypmFilterFilePath, FilterName2, True)
                     End If
 
 
@@ -481,9 +481,9 @@ Public Class frmChange
                 g_frmProgress.F_ViewProgBar("")
 
                 ' FilterName is an empty string when the filter box is unchecked, or a pl path
-                ' otherwise. PmHaniFilePath (Henkan.log in the temp folder) is the log offered to
+                ' otherwise. PmLogFilePath (Henkan.log in the temp folder) is the log offered to
                 ' the user on failure.
-                If F_B2xmlExecuteActivePerl(g_ActivePerlPath, PmB2XMLPath, g_MYBasePath, HenkanNo, InFileName, PmbB2xFileName, HaniSitei, MozirestuNo, FilterName, OutFileName, MypmErrMessage, PmHaniFilePath) = False Then
+                If F_B2xmlExecuteActivePerl(g_ActivePerlPath, PmB2XMLPath, g_MYBasePath, HenkanNo, InFileName, PmbB2xFileName, HaniSitei, MozirestuNo, FilterName, OutFileName, MypmErrMessage, PmLogFilePath) = False Then
                     '進捗中止
                     g_frmProgress.Visible = False
                     '自身をトップに固定
@@ -492,7 +492,7 @@ Public Class frmChange
                     Me.TopMost = False
 
                     msgKekka = MessageBox.Show(ChangeComboBox.Text & "に失敗しました。" & vbCrLf & "エラー内容を表示しますか？", g_AppliTitle, MessageBoxButtons.YesNo, MessageBoxIcon.Exclamation)
-                    If msgKekka = System.Windows.Forms.DialogResult.Yes Then F_OpenTextEditor(PmHaniFilePath)
+                    If msgKekka = System.Windows.Forms.DialogResult.Yes Then F_OpenTextEditor(PmLogFilePath)
                     Exit Sub
                 End If
 

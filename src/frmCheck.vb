@@ -71,7 +71,7 @@ Public Class frmCheck
         Dim FindLen As Integer = 0      '検索長さ
         Dim SelTab As Integer
         Dim SelectTitle() As String
-        Dim ErrWex As String = ""
+        Dim ErrMessage As String = ""
         Dim ColcNo As Integer = 0       '列番号
         Dim SelRow As Integer = 0       '選択行
         Dim ZeroFlg As Boolean = False  'エクセル注意フラグ
@@ -134,7 +134,7 @@ Public Class frmCheck
             End If
 
             Do
-                If F_CheckBunpo(g_CheckFile, SelTab, RowEndFlg, SelectRow, ErrWex, _
+                If F_CheckBunpo(g_CheckFile, SelTab, RowEndFlg, SelectRow, ErrMessage, _
                                 FindRow, FindCol, FindLen, ZeroFlg) = False Then
 
                     '置換ダイアログは閉じる
@@ -166,10 +166,10 @@ Public Class frmCheck
                     Call Activate() '自form
                     '注意ファイル表示
                     If ZeroFlg = True Then
-                        If ErrWex = "" Then
+                        If ErrMessage = "" Then
                             Exit Try
                         End If
-                        Msg = MessageBox.Show(ErrWex, g_AppliTitle, _
+                        Msg = MessageBox.Show(ErrMessage, g_AppliTitle, _
                                            MessageBoxButtons.YesNo, MessageBoxIcon.Exclamation)
                         If Msg = Windows.Forms.DialogResult.Yes Then
                             Call F_OpenTextEditor(g_CheckFile)
@@ -177,8 +177,8 @@ Public Class frmCheck
                         Exit Try
                     End If
                     '注意文字
-                    If ErrWex <> "" Then
-                        MessageBox.Show(ErrWex, g_AppliTitle, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+                    If ErrMessage <> "" Then
+                        MessageBox.Show(ErrMessage, g_AppliTitle, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                     End If
                     Exit Try
                 End If
