@@ -67,12 +67,12 @@ Public Class frmCheck
     '実行ボタン
     Private Sub CheckDoButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CheckDoButton.Click
         Dim FindRow As Integer = 0      '検索行
+        Dim FindEndRow As Integer = 0   '検索終了行
         Dim FindCol As Integer = 0      '検索列
-        Dim FindLen As Integer = 0      '検索長さ
         Dim SelTab As Integer
         Dim SelectTitle() As String
         Dim ErrMessage As String = ""
-        Dim ColcNo As Integer = 0       '列番号
+        Dim SelTopRow As Integer = 0    '選択先頭行
         Dim SelRow As Integer = 0       '選択行
         Dim ZeroFlg As Boolean = False  'エクセル注意フラグ
         Dim Msg As DialogResult
@@ -125,7 +125,7 @@ Public Class frmCheck
                 'ラジオ現在
                 RowEndFlg = False
                 '選択行を取得
-                frmMain.F_GetSelectDataGridRow(SelTab, ColcNo, SelRow)
+                frmMain.F_GetSelectDataGridRow(SelTab, SelTopRow, SelRow)
                 SelectRow = CInt(g_XMLBaseDataSet.Tables(g_DataTableName(SelTab)).Rows(SelRow).Item("DanJiNo"))
             End If
             '段を再表示(全行を開く)
@@ -135,7 +135,7 @@ Public Class frmCheck
 
             Do
                 If F_CheckBunpo(g_CheckFile, SelTab, RowEndFlg, SelectRow, ErrMessage, _
-                                FindRow, FindCol, FindLen, ZeroFlg) = False Then
+                                FindRow, FindEndRow, FindCol, ZeroFlg) = False Then
 
                     '置換ダイアログは閉じる
                     If g_ReplaceFormFlG = True Then
@@ -145,16 +145,16 @@ Public Class frmCheck
                     '選択行の表示
                     If SelTab = 1 Then
                         CType(Owner, frmMain).DanDGV.CurrentCell = CType(Owner, frmMain).DanDGV.Item(0, FindRow)
-                        ' FindCol is used as the last row of the hit, so FindRow=3 and FindCol=5
+                        ' FindEndRow is the last row of the hit, so FindRow=3 and FindEndRow=5
                         ' selects rows 3 to 5. All six columns are selected in the paragraph grid.
-                        For RowCount = FindRow To FindCol
+                        For RowCount = FindRow To FindEndRow
                             For ColCount = 0 To 5
                                 CType(Owner, frmMain).DanDGV.Item(ColCount, RowCount).Selected = True
                             Next
                         Next
                     Else
                         CType(Owner, frmMain).JiDGV.CurrentCell = CType(Owner, frmMain).JiDGV.Item(0, FindRow)
-                        For RowCount = FindRow To FindCol
+                        For RowCount = FindRow To FindEndRow
                             ' The character grid has five columns, 0 to 4.
                             For ColCount = 0 To 4
                                 CType(Owner, frmMain).JiDGV.Item(ColCount, RowCount).Selected = True
