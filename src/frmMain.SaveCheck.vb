@@ -376,12 +376,12 @@ STARTCHECK:
         End Try
     End Function
     ''' <summary>
-    ''' SaveAsLlg True overwrites g_B2XFileName; False asks for a name. On failure it returns False
+    ''' OverwriteFlg True overwrites g_B2XFileName; False asks for a name. On failure it returns False
     ''' with ErrMessage set, or with ErrMessage empty when the user stops at a prompt.
     ''' </summary>
-    Public Function F_SaveB2XFile(ByVal SaveAsLlg As Boolean, ByRef ErrMessage As String) As Boolean
-        'SaveAsLlg=trueならば、テンプレート名を付けないで保存
-        'SaveAsLlg=falseならば、SaveFileDlgでテーブル名をもらって保存
+    Public Function F_SaveB2XFile(ByVal OverwriteFlg As Boolean, ByRef ErrMessage As String) As Boolean
+        'OverwriteFlg=trueならば、テンプレート名を付けないで保存
+        'OverwriteFlg=falseならば、SaveFileDlgでテーブル名をもらって保存
         '保存できなければF_SaveB2XFile = falseで返す
         '      b2xファイルの保存　
         'ユーザーが設定した内容をb2xファイルに上書き保存をする。
@@ -406,7 +406,7 @@ STARTCHECK:
             Else
                 ResultMes = Windows.Forms.DialogResult.No
             End If
-            If SaveAsLlg = False Then
+            If OverwriteFlg = False Then
                 With SaveFileDialog
                     .FileName = ""
                     .Filter = "b2xファイル(*.b2x)|*.b2x"
