@@ -18,7 +18,7 @@ Public Class frmAttri
         ' Only DanJI 1 or 2 with a non-negative row fills the list; anything else leaves it empty.
         If RowIndex < 0 Then Exit Sub
         Dim XMLBaseTable As DataTable
-        Dim XMLBaseDT As DataRow
+        Dim XMLBaseRow As DataRow
         Dim XMLNo As Integer
         Dim sZokuseiNaiyou As String
         Dim sZokusei As String
@@ -27,8 +27,8 @@ Public Class frmAttri
         Dim ti As Integer
         Try
             XMLBaseTable = g_XMLBaseDataSet.Tables(g_DataTableName(DanJI))
-            XMLBaseDT = XMLBaseTable.Rows(RowIndex)
-            XMLNo = XMLBaseDT("XMLNo")
+            XMLBaseRow = XMLBaseTable.Rows(RowIndex)
+            XMLNo = XMLBaseRow("XMLNo")
             Attri_CheckList.Items.Clear()
             sZokuseiNaiyou = g_XMLData(XMLNo).F13_ZokuseiNaiyo
             ' Split on an empty string gives one empty element, so an empty value list still adds
@@ -60,7 +60,7 @@ Public Class frmAttri
         Dim sZokuseiNaiyou As String
         Dim sZokusei As String
         Dim XMLBaseTable As DataTable
-        Dim XMLBaseDT As DataRow
+        Dim XMLBaseRow As DataRow
         Dim DanJINo As Integer
         Dim XMLNo As Integer
         Dim sanaume As String
@@ -98,8 +98,8 @@ Public Class frmAttri
             g_frmProgress.F_ViewProgBar("")
 
             XMLBaseTable = g_XMLBaseDataSet.Tables(g_DataTableName(DanJI))
-            XMLBaseDT = XMLBaseTable.Rows(RowIndex)
-            DanJINo = XMLBaseDT("DanJiNo")
+            XMLBaseRow = XMLBaseTable.Rows(RowIndex)
+            DanJINo = XMLBaseRow("DanJiNo")
 
             'ステータスバー設定（プログレスバー）
             g_frmProgress.F_ViewProgBar("")
